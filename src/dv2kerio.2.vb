@@ -1,0 +1,4 @@
+Partial Public Class dv2kerio
+    Inherits System.Windows.Forms.Form
+
+End Class
