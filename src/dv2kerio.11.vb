@@ -242,8 +242,8 @@ Partial Public Class dv2kerio
         dtKerioUser.Columns.Add("Guid", Type.GetType("System.String"))
 
         ' KerioUserCgf finden
-        If KerioPrg <> "" And System.IO.File.Exists(KerioPrg & "users.csv") Then
-            KerioUserFile = KerioPrg & "users.csv"
+        If KerioPrg <> "" And System.IO.File.Exists(KerioPrg & "\users.csv") Then
+            KerioUserFile = KerioPrg & "\users.csv"
         ElseIf System.IO.File.Exists(Application.StartupPath & "\cfg\users.csv") Then
             KerioUserFile = Application.StartupPath & "\cfg\users.csv"
             CfgInStore = True

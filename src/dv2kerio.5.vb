@@ -112,7 +112,8 @@ Partial Public Class dv2kerio
     ''' <summary>
     ''' Fortschritt wird an dieser Stelle angezeigt
     ''' </summary>
-    Private Sub bgwScan_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bgwMigrate.ProgressChanged
+    Private Sub bgwScan_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bgwScan.ProgressChanged
+        ToolStripStatusLabel2.Text = e.UserState
     End Sub
 
     ''' <summary>
@@ -166,7 +167,7 @@ Partial Public Class dv2kerio
                 bgwScan.ReportProgress(0, Mid(oDir, Len(DvRoot) + 10))
 
                 For Each subDirectory As DirectoryInfo In TempDir.GetDirectories
-                    ScanDir(subDirectory.FullName)
+                    ScanDir(oDir & "\" & subDirectory.Name)
                 Next
 
             Catch ex As Exception
