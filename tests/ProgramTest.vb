@@ -105,12 +105,29 @@ Public MustInherit Class ProgramTest
 
     ''' <summary>Calls a method of the main form that the program keeps private.</summary>
     Protected Function Run(ByVal name As String, ByVal ParamArray args As Object()) As Object
+        Return RunOn(Form, name, args)
+    End Function
+
+    Protected Shared Function RunOn(ByVal target As Object, ByVal name As String, ByVal ParamArray args As Object()) As Object
         Try
-            Return GetType(Global.dv2kerio.dv2kerio).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(Form, args)
+            Return target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(target, args)
         Catch ex As TargetInvocationException
             Throw ex.InnerException
         End Try
     End Function
+
+    ''' <summary>Ends the program's forms, as a new start of the program would find them.</summary>
+    Protected Sub Restart()
+        Global.dv2kerio.My.MyProject.Forms.License = Nothing
+        Global.dv2kerio.My.MyProject.Forms.dv2kerio = Nothing
+        Start()
+    End Sub
+
+    Protected ReadOnly Property Ini As String
+        Get
+            Return File.ReadAllText(Work & "/dv2kerio.ini")
+        End Get
+    End Property
 
     Protected Function Member(ByVal name As String) As Object
         Dim f = GetType(Global.dv2kerio.dv2kerio).GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
