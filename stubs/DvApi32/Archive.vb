@@ -90,6 +90,17 @@ Public Class Account
         End If
         Return values
     End Function
+
+    ''' <summary>The lines of a list file that aren't empty; none without the file.</summary>
+    Friend Shared Function ReadList(ByVal path As String) As List(Of String)
+        Dim lines As New List(Of String)
+        If File.Exists(path) Then
+            For Each line As String In File.ReadAllLines(path)
+                If line.Trim() <> "" Then lines.Add(line.Trim())
+            Next
+        End If
+        Return lines
+    End Function
 End Class
 
 Public Class SiteInformation
@@ -193,13 +204,7 @@ Public Class Archive
     End Property
 
     Friend Function ItemFiles() As List(Of String)
-        Dim names As New List(Of String)
-        If File.Exists(Folder & "/archive.dat") Then
-            For Each line As String In File.ReadAllLines(Folder & "/archive.dat")
-                If line.Trim() <> "" Then names.Add(line.Trim())
-            Next
-        End If
-        Return names
+        Return Account.ReadList(Folder & "/archive.dat")
     End Function
 
     Public Function GetArchiveEntryByID(ByVal ID As String) As MessageItem2
@@ -264,14 +269,10 @@ Public Class AddressBook
 End Class
 
 Public Class AddressCategories
-    Private ReadOnly Names As New List(Of String)
+    Private ReadOnly Names As List(Of String)
 
     Friend Sub New(ByVal path As String)
-        If File.Exists(path) Then
-            For Each line As String In File.ReadAllLines(path)
-                If line.Trim() <> "" Then Names.Add(line.Trim())
-            Next
-        End If
+        Names = Account.ReadList(path)
     End Sub
 
     Public ReadOnly Property Count As Integer
