@@ -1,4 +1,4 @@
-''' <summary>The jobs that hand a file to another program: the manual, the INI in debug mode, the log.</summary>
+''' <summary>The jobs that hand a file to another program (the manual, the INI in debug mode, the log) and the exit.</summary>
 Public Class HandOverTests
     Inherits ProgramTest
 
@@ -65,5 +65,19 @@ Public Class HandOverTests
         Start()
         Run("Button501_Click", Nothing, EventArgs.Empty)
         Assert.True(Opened("xedit", "./log/dv2kerio.log"))
+    End Sub
+
+    <Fact>
+    Public Sub CloseEndsTheProgram()
+        ' Without David the program offers "Schließen" alone, and it has the focus after the tab key.
+        Environment.SetEnvironmentVariable("DAVID_ROOT", Nothing)
+        Dim startInfo As New ProcessStartInfo("mono", "dv2kerio.exe") With {.WorkingDirectory = Application.StartupPath, .UseShellExecute = False}
+        Using program As System.Diagnostics.Process = System.Diagnostics.Process.Start(startInfo)
+            System.Diagnostics.Process.Start("sh", "-c ""w=$(timeout 30 xdotool search --sync --onlyvisible --name '^dv2kerio$' | head -1) && sleep 2 && xdotool key --window $w Tab space""").WaitForExit()
+            Dim ended As Boolean = program.WaitForExit(30000)
+            If Not ended Then program.Kill()
+            Assert.True(ended)
+            Assert.Equal(0, program.ExitCode)
+        End Using
     End Sub
 End Class

@@ -41,6 +41,7 @@ Public MustInherit Class ProgramTest
         Global.dv2kerio.My.MyProject.Forms.Match = Nothing
         Global.dv2kerio.My.MyProject.Forms.License = Nothing
         Global.dv2kerio.My.MyProject.Forms.dv2kerio = Nothing
+        Application.DoEvents()
         Environment.CurrentDirectory = OldDir
         Directory.Delete(Root, True)
     End Sub
