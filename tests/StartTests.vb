@@ -1,5 +1,3 @@
-Imports Microsoft.Win32
-
 ''' <summary>The start: options from dv2kerio.ini and the command line, David through the API, Kerio.</summary>
 Public Class StartTests
     Inherits ProgramTest
