@@ -53,9 +53,12 @@ Partial Public Class dv2kerio
 
                 For Each R In dtFolder.Rows
                     Select Case LCase(R(0))
-                        ' Only these known subfolder names of the user directory are queued. Any
-                        ' other subfolder is skipped.
+                        ' David's own folders of a user (columns 3 to 8 queue in, out, address, cal,
+                        ' todo and system\drafts; the rest are system folders) are skipped. Every
+                        ' other subfolder is one of the user's own folders.
                         Case "$remind$", "address", "cal", "in", "out", "shortcut", "system", "temp", "todo", "txtmdl"
+
+                        Case Else
                             dtScanjob.Rows.Add(DvRoot + "\archive\" + "user" + "\" + DataGridView301.Rows(i).Cells(2).Value + "\" + LCase(R(0)))
                     End Select
                 Next

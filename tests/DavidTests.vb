@@ -99,8 +99,6 @@ Public Class DavidTests
         InstallKerio(KerioCfg("beispiel.de"))
         Start()
         Run("ShowUserFolder")
-        ' Without "Eigene Ordner" each folder is scanned once, as the rules' targets need.
-        Form.DataGridView301.Rows(0).Cells(9).Value = False
         Run("Button304_Click", Nothing, EventArgs.Empty)
         WaitForScan()
         Run("CreateMigrationJob")

@@ -94,6 +94,9 @@ Public Class FolderTests
         Dim archives = CType(Member("dtArchive"), DataTable).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToList()
         Assert.Contains(DvRoot & "\archive\user\00000001\in\projekte\2020", archives)
         Assert.Contains(DvRoot & "\archive\service", archives)
+        ' "Eigene Ordner" adds the user's own archive, and no standard folder a second time.
+        Assert.Contains(DvRoot & "\archive\user\00000001\privat", archives)
+        Assert.Equal(archives.Distinct().Count(), archives.Count)
         Assert.Contains("user\00000001\in\projekte", shown)
         ' Only the archives outside the users' folders are offered as public folders.
         Assert.Equal(1, Form.DataGridView401.RowCount)

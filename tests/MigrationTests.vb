@@ -55,6 +55,7 @@ Public Class MigrationTests
         Assert.Contains("SUMMARY:Teambesprechung", Eml(box & "Calendar", 1))
         Assert.Contains("STATUS:IN-PROCESS", Eml(box & "Tasks", 1))
         Assert.Contains("Subject: Entwurf Rundschreiben", Eml(box & "Drafts", 1))
+        Assert.Contains("Subject: Urlaubsplanung", Eml(box & "Privat", 1))
         Assert.Contains("Subject: Willkommen", Eml("beispiel.de/#public/Benutzer/Erika Eins/INBOX", 1))
         Assert.Contains("Subject: Anfrage Lieferzeit", Eml("beispiel.de/#public/Service", 1))
         Assert.StartsWith("T1", File.ReadAllText(Mail & box & "Contacts/status.fld"))
@@ -78,7 +79,7 @@ Public Class MigrationTests
         Assert.Equal(box & "Calendar", job("user\00000001\cal"))
         Assert.Equal(box & "Tasks", job("user\00000001\todo"))
         Assert.Equal(box & "Drafts", job("user\00000001\system\drafts"))
-        Assert.Equal(box & "System", job("user\00000001\system"))
+        Assert.Equal(box & "Privat", job("user\00000001\privat"))
         Assert.Equal("beispiel.de\#public\Benutzer\Erika Eins\INBOX", job("user\00000002\in"))
         Assert.Equal("beispiel.de\#public\Service", job("service"))
 
