@@ -49,8 +49,10 @@ Public Class KerioTests
         Start()
         Form.CheckBox233.Checked = True
         Form.CheckBox234.Checked = True
+        CType(Member("dtUser"), DataTable).Rows(0)(1) = "Max Röth"
         Run("SaveKerioUserCfg")
         Dim written As String = File.ReadAllText(Kerio & "/users.cfg")
+        Assert.Contains("<variable name=""Fullname"">Max Röth</variable>", written)
         Assert.Contains("<variable name=""Name"">max.muster</variable>", written)
         Assert.Contains("<variable name=""MailAddress"">mm</variable>", written)
         Assert.Contains("<variable name=""Description"">Windows User: mmuster, David User: 00000001</variable>", written)

@@ -33,7 +33,7 @@ Public Class MigrationTests
         Next
         Form.GesamtObj = 100
         Run("MigrationJob")
-        Return File.ReadAllText(Work & "/log/dv2kerio.log")
+        Return File.ReadAllText(Work & "/log/dv2kerio.log", Ansi)
     End Function
 
     Private Function Eml(ByVal folder As String, ByVal number As Integer) As String
@@ -60,7 +60,7 @@ Public Class MigrationTests
         Assert.Contains("Subject: Anfrage Lieferzeit", Eml("beispiel.de/#public/Service", 1))
         Assert.StartsWith("T1", File.ReadAllText(Mail & box & "Contacts/status.fld"))
         Assert.EndsWith("WIPF.Contact" & vbCrLf, File.ReadAllText(Mail & box & "Contacts/status.fld"))
-        Dim logText As String = File.ReadAllText(Work & "/log/dv2kerio.log")
+        Dim logText As String = File.ReadAllText(Work & "/log/dv2kerio.log", Ansi)
         Assert.Contains("Filter: David Errorlog Eintrag übersprungen, user\00000001\in,Zustellung fehlgeschlagen", logText)
         Assert.Contains("Migration abgeschlossen", logText)
         Assert.EndsWith("Abgeschlossen" & vbLf & vbLf, Log)

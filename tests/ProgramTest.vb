@@ -16,6 +16,8 @@ Public MustInherit Class ProgramTest
     Protected ReadOnly Site As String = Root & "/david"
     Protected ReadOnly Work As String = Root & "/work"
     Protected ReadOnly Kerio As String = Root & "/kerio"
+    ''' <summary>The ANSI code page of the program's own files (Windows-1252).</summary>
+    Protected Shared ReadOnly Ansi As Encoding = Encoding.GetEncoding(1252)
     Private ReadOnly OldDir As String = Environment.CurrentDirectory
 
     Shared Sub New()
@@ -37,7 +39,7 @@ Public MustInherit Class ProgramTest
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        FileSystem.FileClose()
+        Global.dv2kerio.FileSystem.FileClose()
         Global.dv2kerio.My.MyProject.Forms.Match = Nothing
         Global.dv2kerio.My.MyProject.Forms.License = Nothing
         Global.dv2kerio.My.MyProject.Forms.dv2kerio = Nothing

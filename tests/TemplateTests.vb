@@ -30,10 +30,10 @@ Public Class TemplateTests
         Assert.Equal("<p>Mit freundlichen Grüßen<br>##fullname##<br>##jobtitle##<br>Tel. ##phone##</p>", Form.dtFooter.Rows(0)(1))
         Assert.Equal("keine", Form.dtFooter.Rows(1)(1))
 
-        ' The footer reaches the domain in mailserver.cfg.
+        ' The footer reaches the domain in mailserver.cfg, in UTF-8.
         Form.CheckBox233.Checked = True
         Run("SaveKerioCfg")
-        Assert.Contains("<variable name=""Footer"">html:&lt;p&gt;Mit freundlichen Gr", File.ReadAllText(Kerio & "/mailserver.cfg"))
+        Assert.Contains("<variable name=""Footer"">html:&lt;p&gt;Mit freundlichen Grüßen", File.ReadAllText(Kerio & "/mailserver.cfg"))
     End Sub
 
     <Fact>
