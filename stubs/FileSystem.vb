@@ -1,7 +1,8 @@
-' Stand-in for Visual Basic's sequential-file functions (see README): on Windows they read and
-' write the ANSI code page (Encoding.Default), which every file of the program is built for; Mono's
-' Microsoft.VisualBasic uses UTF-8 there. In the program's root namespace, so that its unqualified
-' calls reach these members; just the ones it calls, lines ending in CRLF as on Windows.
+' Stand-in for Visual Basic's sequential-file functions and Kill (see README): on Windows the
+' former read and write the ANSI code page (Encoding.Default), which every file of the program is
+' built for, where Mono's Microsoft.VisualBasic uses UTF-8; and Mono's Kill throws on the UNC-style
+' paths of the David site (\\a\b\c). In the program's root namespace, so that its unqualified calls
+' reach these members; just the ones it calls, lines ending in CRLF as on Windows.
 Imports System.IO
 
 Friend Module FileSystem
@@ -49,6 +50,12 @@ Friend Module FileSystem
         LineInput = DirectCast(Files(FileNumber), StreamReader).ReadLine()
         If LineInput Is Nothing Then Throw New EndOfStreamException("Eingabe hinter Dateiende")
     End Function
+
+    ''' <summary>Deletes the file; one that isn't there is an error.</summary>
+    Public Sub Kill(ByVal PathName As String)
+        If Not File.Exists(PathName) Then Throw New FileNotFoundException("Datei nicht gefunden", PathName)
+        File.Delete(PathName)
+    End Sub
 
     Public Function EOF(ByVal FileNumber As Integer) As Boolean
         Return DirectCast(Files(FileNumber), StreamReader).Peek() < 0

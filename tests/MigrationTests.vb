@@ -36,8 +36,14 @@ Public Class MigrationTests
         Return File.ReadAllText(Work & "/log/dv2kerio.log", Ansi)
     End Function
 
-    Private Function Eml(ByVal folder As String, ByVal number As Integer) As String
-        Return File.ReadAllText(Mail & folder & "/#msgs/" & number.ToString("x8") & ".eml")
+    ''' <summary>A message of the store, read in UTF-8 or in the given encoding.</summary>
+    Private Function Eml(ByVal folder As String, ByVal number As Integer, Optional ByVal encoding As Text.Encoding = Nothing) As String
+        Return File.ReadAllText(Mail & folder & "/#msgs/" & number.ToString("x8") & ".eml", If(encoding, Text.Encoding.UTF8))
+    End Function
+
+    ''' <summary>A file of the David site in base64, to be found in a message's joined lines.</summary>
+    Private Function Base64(ByVal siteFile As String) As String
+        Return Convert.ToBase64String(File.ReadAllBytes(Site & "/" & siteFile))
     End Function
 
     <Fact>
@@ -46,6 +52,8 @@ Public Class MigrationTests
         Run("Button404_Click", Nothing, EventArgs.Empty)
         Dim box As String = "beispiel.de/max.muster/"
         Assert.Contains("Subject: Angebot Büromaterial", Eml(box & "INBOX", 1))
+        Assert.Contains("filename=""angebot.txt""", Eml(box & "INBOX", 1))
+        Assert.Contains(Base64("archive/user/00000001/in/00000001.$00"), Eml(box & "INBOX", 1).Replace(vbCrLf, ""))
         Assert.Contains("Content-Type: image/tiff", Eml(box & "INBOX", 2))
         Assert.Contains("Content-Type: audio/wav", Eml(box & "INBOX", 3))
         Assert.Contains("Subject: Bestellung Büromaterial", Eml(box & "Sent Items", 1))
@@ -57,7 +65,14 @@ Public Class MigrationTests
         Assert.Contains("Subject: Entwurf Rundschreiben", Eml(box & "Drafts", 1))
         Assert.Contains("Subject: Urlaubsplanung", Eml(box & "Privat", 1))
         Assert.Contains("Subject: Willkommen", Eml("beispiel.de/#public/Benutzer/Erika Eins/INBOX", 1))
+        ' The packed archives: the contact in Windows-1252, as it declares, and the side files.
+        Dim contact As String = Eml("beispiel.de/#public/Benutzer/Erika Eins/Contacts", 1, Ansi)
+        Assert.Contains("charset=""iso-8859-1""", contact)
+        Assert.Contains("FN:Petra Säger", contact)
+        Assert.Contains(Base64("packed/user/00000002/address/00000001.$00"), contact.Replace(vbCrLf, ""))
         Assert.Contains("Subject: Anfrage Lieferzeit", Eml("beispiel.de/#public/Service", 1))
+        Assert.Contains(Base64("packed/service/00000001.$00"), Eml("beispiel.de/#public/Service", 1).Replace(vbCrLf, ""))
+        Assert.Contains(Base64("packed/service/00000002.001"), Eml("beispiel.de/#public/Service", 2))
         Assert.StartsWith("T1", File.ReadAllText(Mail & box & "Contacts/status.fld"))
         Assert.EndsWith("WIPF.Contact" & vbCrLf, File.ReadAllText(Mail & box & "Contacts/status.fld"))
         Dim logText As String = File.ReadAllText(Work & "/log/dv2kerio.log", Ansi)
@@ -167,6 +182,21 @@ Public Class MigrationTests
         Assert.StartsWith("BEGIN:VCALENDAR", calendar)
         Assert.Contains("DTSTART:20200706T090000", calendar)
         Assert.Contains("SUMMARY:Teambesprechung", calendar)
+    End Sub
+
+    <Fact>
+    Public Sub FaxesOfAPackedArchiveGetTheirImagesThroughTheTempArchive()
+        File.Copy(Site & "/archive/service/00000002", Site & "/archive/service/00000003")
+        File.WriteAllBytes(Site & "/packed/service/00000003.001", {73, 73, 42, 0, 3})
+        File.WriteAllBytes(Site & "/packed/service/00000003.0tn", {0})
+        File.AppendAllText(Site & "/archive/service/archive.dat", "00000003" & vbLf)
+        InstallKerio(KerioCfg("beispiel.de"), Users)
+        Start()
+        Dim logText As String = Migrate("service", "beispiel.de\#public\Service")
+        Assert.Contains(Base64("packed/service/00000002.001"), Eml("beispiel.de/#public/Service", 2))
+        Assert.Contains(Base64("packed/service/00000003.001"), Eml("beispiel.de/#public/Service", 3))
+        Assert.Contains("0 Fehler", logText)
+        Assert.False(Directory.Exists(Site & "/archive/$dv2kerio$"))
     End Sub
 
     <Fact>

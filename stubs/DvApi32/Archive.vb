@@ -5,6 +5,7 @@
 '   categories.txt    the address categories, one a line
 '   archive\...       one folder an archive, with archive.inf (DisplayName, DisplayType, Packed)
 '                     and archive.dat (the item files in order, one a line)
+'   packed\...        a packed archive's side files, in the folders of its archive below "archive"
 ' The .inf and item files are "Name: value" lines; an item's body follows the first empty line.
 
 Public Interface IApplication
@@ -151,6 +152,14 @@ Public Class Archive
     Friend ReadOnly Property Folder As String
         Get
             Return Owner.Root & "/archive" & If(Rel = "", "", "/" & Rel.Replace("\", "/"))
+        End Get
+    End Property
+
+    ''' <summary>Where the items' side files lie: beside them, or for a packed archive in the same
+    ''' folders below "packed" at the site's root.</summary>
+    Friend ReadOnly Property Parts As String
+        Get
+            Return If(Packed, Owner.Root & "/packed" & Folder.Substring((Owner.Root & "/archive").Length), Folder)
         End Get
     End Property
 

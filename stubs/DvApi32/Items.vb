@@ -4,11 +4,14 @@
 ' are dates written dd.MM.yyyy HH:mm:ss. Attachments: lists the attachment names, comma-separated;
 ' attachment n is the file beside the item named item.$0n. Fields that the file lacks are empty.
 ' An archive.dat line with "\" names a file below "archive" in another folder (a link, an errlog entry).
+' The side files (item.001, item.0tn, item.$00 ...) of a packed archive lie below "packed" instead.
 
-''' <summary>The native DvApi32 part reads the first field, the item file's path on this machine.</summary>
+''' <summary>The native DvApi32 part reads the first two fields: the item file's path on this machine
+''' and the path of its side files without their endings.</summary>
 <StructLayout(LayoutKind.Sequential)>
 Public Class MailItem
     Public FilePath As String
+    Friend Parts As String
     Friend Entry As String
     Friend Owner As Object
     Friend Values As Object
@@ -36,7 +39,9 @@ Public Class MessageItem2
     Implements IMessageItem2
 
     Friend Shared Function Load(ByVal owner As Archive, ByVal name As String) As MessageItem2
-        Dim path As String = If(name.Contains("\"), owner.Owner.Root & "/archive/" & name.Replace("\", "/"), owner.Folder & "/" & name)
+        Dim home As Archive = If(name.Contains("\"), New Archive(owner.Owner, name.Substring(0, name.LastIndexOf("\"c))), owner)
+        Dim leaf As String = name.Substring(name.LastIndexOf("\"c) + 1)
+        Dim path As String = home.Folder & "/" & leaf
         Dim text As String = File.ReadAllText(path).Replace(vbCrLf, vbLf)
         Dim split As Integer = text.IndexOf(vbLf & vbLf)
         Dim data As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
@@ -63,6 +68,7 @@ Public Class MessageItem2
             Case Else : item = New MessageItem2
         End Select
         item.FilePath = path
+        item.Parts = home.Parts & "/" & leaf
         item.Entry = name
         item.Owner = owner
         item.Values = data
@@ -151,7 +157,7 @@ Public Class Attachments
 
     Default Public ReadOnly Property Item(ByVal Index As Integer) As Attachment
         Get
-            Return New Attachment(Names(Index).Trim(), Owner.Fields.Item("FileName").Value & ".$" & Index.ToString("X2"))
+            Return New Attachment(Names(Index).Trim(), Owner.Fields.Item("FileName").Value & ".$" & Index.ToString("X2"), Owner.Parts & ".$" & Index.ToString("X2"))
         End Get
     End Property
 End Class
@@ -159,14 +165,17 @@ End Class
 Public Class Attachment
     Public ReadOnly Property FileName As String
     Public ReadOnly Property _Path As String
+    ''' <summary>Where the file lies: at _Path, or packed away in a packed archive.</summary>
+    Private ReadOnly Stored As String
 
-    Friend Sub New(ByVal name As String, ByVal path As String)
+    Friend Sub New(ByVal name As String, ByVal path As String, ByVal stored As String)
         FileName = name
         _Path = path
+        Me.Stored = stored
     End Sub
 
     Public Sub CopyOut(ByVal Folder As String, ByVal Name As String)
-        File.Copy(_Path, Folder & "\" & Name, True)
+        File.Copy(Stored, Folder & "\" & Name, True)
     End Sub
 End Class
 
@@ -174,11 +183,13 @@ End Class
 Public Class FaxItem
     Inherits MessageItem2
 
-    ''' <summary>Copies the item and its side files (item.*) into the archive and lists it there.</summary>
+    ''' <summary>Copies the item and its side files (item.*) into the archive, the side files where
+    ''' that archive keeps them, and lists it there.</summary>
     Public Sub Copy(ByVal Target As Archive)
         Dim name As String = IO.Path.GetFileName(FilePath)
-        For Each f As String In Directory.GetFiles(IO.Path.GetDirectoryName(FilePath), name & "*")
-            If f = FilePath OrElse f.StartsWith(FilePath & ".") Then File.Copy(f, Target.Folder & "/" & IO.Path.GetFileName(f), True)
+        File.Copy(FilePath, Target.Folder & "/" & name, True)
+        For Each f As String In Directory.GetFiles(IO.Path.GetDirectoryName(Parts), name & "*")
+            If f.StartsWith(Parts & ".") Then File.Copy(f, Target.Parts & "/" & IO.Path.GetFileName(f), True)
         Next
         File.AppendAllText(Target.Folder & "/archive.dat", name & vbLf)
     End Sub

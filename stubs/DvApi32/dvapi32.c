@@ -1,15 +1,17 @@
 /* Stand-in for the two native exports of Tobit David's DvApi32.dll (see README).
- * The item arrives as a pointer to the fields of DvApi32.MailItem; the first one is the path of
- * the item file ("Name: value" header lines, an empty line, the body). */
+ * The item arrives as a pointer to the fields of DvApi32.MailItem: the path of the item file
+ * ("Name: value" header lines, an empty line, the body), then the path of its side files without
+ * their endings (attachment n is parts.$0n, beside the item or packed away). */
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
 #include <strings.h>
 #include <time.h>
 
-typedef struct { const char *path; } item_t;
+typedef struct { const char *path; const char *parts; } item_t;
 
-static char *read_item(const char *path)
+/* The whole file, with a NUL after it; its length in size when size isn't NULL. */
+static char *read_item(const char *path, long *size)
 {
     FILE *f = fopen(path, "rb");
     long n;
@@ -21,6 +23,7 @@ static char *read_item(const char *path)
     text = calloc(n + 1, 1);
     if (text && fread(text, 1, n, f) != (size_t)n) { free(text); text = NULL; }
     fclose(f);
+    if (text && size) *size = n;
     return text;
 }
 
@@ -41,6 +44,19 @@ static void field(const char *text, const char *name, char *out, size_t size)
         p += n;
         if (*p == '\r') p++;
         if (*p == '\n') p++;
+    }
+}
+
+/* data as base64, in lines of 76 characters */
+static void base64(FILE *out, const unsigned char *data, long n)
+{
+    static const char digits[] = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789+/";
+    long i;
+    for (i = 0; i < n; i += 3) {
+        unsigned long v = (unsigned long)data[i] << 16 | (i + 1 < n ? data[i + 1] << 8 : 0) | (i + 2 < n ? data[i + 2] : 0);
+        fprintf(out, "%c%c%c%c", digits[v >> 18], digits[v >> 12 & 63],
+                i + 1 < n ? digits[v >> 6 & 63] : '=', i + 2 < n ? digits[v & 63] : '=');
+        if ((i / 3 + 1) % 19 == 0 || i + 3 >= n) fputs("\r\n", out);
     }
 }
 
@@ -68,12 +84,13 @@ long long DVEmlFromMailItem(item_t *item, char *file_name)
 {
     static const char *days[] = {"Sun", "Mon", "Tue", "Wed", "Thu", "Fri", "Sat"};
     static const char *months[] = {"Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec"};
-    char tmp[] = "/tmp/dvemlXXXXXX.tmp", value[1024], zone[8];
+    char tmp[] = "/tmp/dvemlXXXXXX.tmp", value[1024], zone[8], names[1024], part[1024], *name, *next;
     struct tm tm;
-    char *text;
+    char *text, *data;
     FILE *out;
-    int fd;
-    if (!item || !item->path || !(text = read_item(item->path))) return 0;
+    int fd, i;
+    long size;
+    if (!item || !item->path || !(text = read_item(item->path, NULL))) return 0;
     fd = mkstemps(tmp, 4);
     if (fd < 0 || !(out = fdopen(fd, "wb"))) { free(text); return 0; }
     field(text, "SRFrom", value, sizeof value);
@@ -88,7 +105,28 @@ long long DVEmlFromMailItem(item_t *item, char *file_name)
         fprintf(out, "Date: %s, %02d %s %d %02d:%02d:%02d %s\r\n", days[tm.tm_wday], tm.tm_mday,
                 months[tm.tm_mon], tm.tm_year + 1900, tm.tm_hour, tm.tm_min, tm.tm_sec, zone);
     }
-    fprintf(out, "MIME-Version: 1.0\r\nContent-Type: text/plain; charset=utf-8\r\n\r\n%s", body(text));
+    fputs("MIME-Version: 1.0\r\n", out);
+    /* With attachments: multipart/mixed, the body first, then each listed attachment from its
+     * part file; a part file past the listed names (a placeholder) is none. */
+    field(text, "Attachments", names, sizeof names);
+    if (!names[0]) {
+        fprintf(out, "Content-Type: text/plain; charset=utf-8\r\n\r\n%s", body(text));
+    } else {
+        fprintf(out, "Content-Type: multipart/mixed; boundary=\"dvapi32-part\"\r\n\r\n"
+                     "--dvapi32-part\r\nContent-Type: text/plain; charset=utf-8\r\n\r\n%s\r\n", body(text));
+        for (name = names, i = 0; name; name = next, i++) {
+            if ((next = strchr(name, ','))) *next++ = 0;
+            while (*name == ' ') name++;
+            snprintf(part, sizeof part, "%s.$%02X", item->parts, i);
+            if (!(data = read_item(part, &size))) { fclose(out); remove(tmp); free(text); return 0; }
+            fprintf(out, "--dvapi32-part\r\nContent-Type: application/octet-stream; name=\"%s\"\r\n"
+                         "Content-Transfer-Encoding: base64\r\n"
+                         "Content-Disposition: attachment; filename=\"%s\"\r\n\r\n", name, name);
+            base64(out, (unsigned char *)data, size);
+            free(data);
+        }
+        fputs("--dvapi32-part--\r\n", out);
+    }
     fclose(out);
     free(text);
     snprintf(file_name, 260, "%s", tmp);
@@ -110,7 +148,7 @@ long long DVVCalendarFromCalendarItem(item_t *item, const char *path)
     char target[1024], value[1024], *p, *text;
     const char *b;
     FILE *out;
-    if (!item || !item->path || !path || !(text = read_item(item->path))) return 0;
+    if (!item || !item->path || !path || !(text = read_item(item->path, NULL))) return 0;
     snprintf(target, sizeof target, "%s", path);
     for (p = target; *p; p++) if (*p == '\\') *p = '/';
     if (!(out = fopen(target, "wb"))) { free(text); return 0; }
