@@ -97,9 +97,10 @@ Public Class Match
         ' This empties dsFooterCfg, so SaveFooter can add dtDomFooter and dtUserVars to it again.
         dv2kerio.dsFooterCfg.Reset()
 
-        ' Only the first call builds both grids. Later calls keep the grids of the hidden form and
-        ' only rebuild dtUserVars from DataGridView201.
-        If dv2kerio.dtFooter.Rows.Count = 0 Then
+        ' Only the first call builds both grids, and a new form after closing builds them again.
+        ' Later calls keep the grids of the hidden form and only rebuild dtUserVars from
+        ' DataGridView201.
+        If dv2kerio.dtFooter.Rows.Count = 0 Or DataGridView201.RowCount = 0 Then
             LoadFooter()
             LoadUserVars()
         Else

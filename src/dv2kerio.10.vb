@@ -148,113 +148,120 @@ Partial Public Class dv2kerio
                 ' Records are 725 characters long, and only the first 275 are parsed. CInt rounds,
                 ' e.g. a length of 1100 gives 1.52, so 2 records.
                 For i = 0 To CInt(Len(Content) / 725) - 1
-                    KAbsender = ""
-                    Empfaenger = ""
-                    Absender = ""
-                    Zielordner = ""
-                    TAbsender = ""
-                    Datensatz = Mid(Mid(Content, i * 725 + 1, i * 725 + 725), 1, 275)
-                    Do While Strings.Right(Datensatz, 1) = vbNullChar
-                        Datensatz = Mid(Datensatz, 1, Len(Datensatz) - 1)
-                    Loop
+                    Try
+                        KAbsender = ""
+                        Empfaenger = ""
+                        Absender = ""
+                        Zielordner = ""
+                        TAbsender = ""
+                        Datensatz = Mid(Mid(Content, i * 725 + 1, i * 725 + 725), 1, 275)
+                        Do While Strings.Right(Datensatz, 1) = vbNullChar
+                            Datensatz = Mid(Datensatz, 1, Len(Datensatz) - 1)
+                        Loop
 
-                    ' Art is the decimal code of the second character, e.g. Chr(8) gives "8".
-                    Art = Trim(Str(Asc(Mid(Datensatz, 2, 1))))
-                    Benutzer = Mid(Datensatz, 3, 135)
-                    Benutzer = Mid(Benutzer, 1, InStr(Benutzer, Chr(0)) - 1)
-                    Benutzer = System.Text.Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Benutzer))
-                    Datensatz = Mid(Datensatz, 139)
-                    Do While Datensatz <> ""
-                        If InStr(Mid(Datensatz, 2), Chr(0)) Then
-                            Feld = Mid(Datensatz, 2, InStr(Mid(Datensatz, 2), Chr(0)) - 1)
-                            Datensatz = Mid(Datensatz, InStr(Mid(Datensatz, 2), Chr(0)) + 1)
-                        Else
-                            Feld = Mid(Datensatz, 2)
-                            Datensatz = ""
+                        ' Art is the decimal code of the second character, e.g. Chr(8) gives "8".
+                        Art = Trim(Str(Asc(Mid(Datensatz, 2, 1))))
+                        Benutzer = Mid(Datensatz, 3, 135)
+                        Benutzer = Mid(Benutzer, 1, InStr(Benutzer, Chr(0)) - 1)
+                        Benutzer = System.Text.Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Benutzer))
+                        Datensatz = Mid(Datensatz, 139)
+                        Do While Datensatz <> ""
+                            If InStr(Mid(Datensatz, 2), Chr(0)) Then
+                                Feld = Mid(Datensatz, 2, InStr(Mid(Datensatz, 2), Chr(0)) - 1)
+                                Datensatz = Mid(Datensatz, InStr(Mid(Datensatz, 2), Chr(0)) + 1)
+                            Else
+                                Feld = Mid(Datensatz, 2)
+                                Datensatz = ""
+                            End If
+                            Select Case Mid(Feld, 1, 1)
+                                Case Chr(&H4)
+                                    Absender = Mid(Feld, 2)
+                                Case Chr(&H3)
+                                    Empfaenger = Mid(Feld, 2)
+                                Case Chr(&H2)
+                                    KAbsender = Mid(Feld, 2)
+                                Case Chr(&H1)
+                                    DvZielordner = LCase(Mid(Feld, 2))
+                            End Select
+                        Loop
+                        ' A tag-2 value containing "@" is a sender address; any other value is subject
+                        ' text.
+                        If InStr(KAbsender, "@") Then
+                            Zielordner = KAbsender
+                        ElseIf KAbsender <> "" Then
+                            TAbsender = KAbsender
                         End If
-                        Select Case Mid(Feld, 1, 1)
-                            Case Chr(&H4)
-                                Absender = Mid(Feld, 2)
-                            Case Chr(&H3)
-                                Empfaenger = Mid(Feld, 2)
-                            Case Chr(&H2)
-                                KAbsender = Mid(Feld, 2)
-                            Case Chr(&H1)
-                                DvZielordner = LCase(Mid(Feld, 2))
-                        End Select
-                    Loop
-                    ' A tag-2 value containing "@" is a sender address; any other value is subject
-                    ' text.
-                    If InStr(KAbsender, "@") Then
-                        Zielordner = KAbsender
-                    ElseIf KAbsender <> "" Then
-                        TAbsender = KAbsender
-                    End If
-                    If Zielordner = "" And InStr(Empfaenger, "@") Then
-                        Zielordner = Empfaenger
-                    ElseIf TAbsender = "" And Empfaenger <> "" And Not Art = "8" Then
-                        TAbsender = Empfaenger
-                    End If
-                    If Not Zielordner = "" And InStr(Absender, "@") Then
-                        AbsenderAlias = Empfaenger
-                        Zielordner = Absender
-                    ElseIf TAbsender = "" And Absender <> "" And Not Art = "8" Then
-                        TAbsender = Empfaenger
-                    End If
-                    ' The user's own trash folder becomes the Junk E-mail folder.
-                    If (LCase(DvZielordner)).EndsWith("archive\user\" & TBenutzer & "\system\trash") Then
-                        DvZielordner = "Junk E-mail"
-                    Else
-                        ' Len(DvRoot) + 10 skips the root and the following "\archive\".
-                        DvZielordner = TranslateDvFolder(Mid(DvZielordner, Len(DvRoot) + 10))
-                        If Not DvZielordner = "" Then
-                            ' The first segment must be this mailbox or "#public". Targets in
-                            ' other users' mailboxes are dropped. A value without "/" fails here,
-                            ' and the Catch below then ends processing of the rest of this user's
-                            ' records.
-                            SPart = Mid(DvZielordner, 1, InStr(DvZielordner, "/") - 1)
-                            DvZielordner = Mid(DvZielordner, InStr(DvZielordner, "/") + 1)
-                            If LCase(SPart) = "#public" Then
-                                DvZielordner = "Public Folders/" & DvZielordner
-                            ElseIf Not SPart = KBenutzer Then
-                                DvZielordner = ""
+                        If Zielordner = "" And InStr(Empfaenger, "@") Then
+                            Zielordner = Empfaenger
+                        ElseIf TAbsender = "" And Empfaenger <> "" And Not Art = "8" Then
+                            TAbsender = Empfaenger
+                        End If
+                        If Not Zielordner = "" And InStr(Absender, "@") Then
+                            AbsenderAlias = Empfaenger
+                            Zielordner = Absender
+                        ElseIf TAbsender = "" And Absender <> "" And Not Art = "8" Then
+                            TAbsender = Absender
+                        End If
+                        ' The user's own trash folder becomes the Junk E-mail folder.
+                        If (LCase(DvZielordner)).EndsWith("archive\user\" & TBenutzer & "\system\trash") Then
+                            DvZielordner = "Junk E-mail"
+                        Else
+                            ' Len(DvRoot) + 10 skips the root and the following "\archive\".
+                            DvZielordner = TranslateDvFolder(Mid(DvZielordner, Len(DvRoot) + 10))
+                            If Not DvZielordner = "" Then
+                                ' The first segment must be this mailbox or "#public". Targets in
+                                ' other users' mailboxes are dropped. A value without "/" fails here,
+                                ' and the Catch below skips this record.
+                                SPart = Mid(DvZielordner, 1, InStr(DvZielordner, "/") - 1)
+                                DvZielordner = Mid(DvZielordner, InStr(DvZielordner, "/") + 1)
+                                If LCase(SPart) = "#public" Then
+                                    DvZielordner = "Public Folders/" & DvZielordner
+                                ElseIf Not SPart = KBenutzer Then
+                                    DvZielordner = ""
+                                End If
                             End If
                         End If
-                    End If
-                    ' A rule is written only with a target folder and at least one condition.
-                    If Not DvZielordner = "" AndAlso (Not TAbsender = "" Or Not Zielordner = "") Then
-                        dtVerteil.Rows.Add(Art, TBenutzer, Benutzer, TAbsender, AbsenderAlias, Zielordner, DvZielordner)
+                        ' A rule is written only with a target folder and at least one condition.
+                        If Not DvZielordner = "" AndAlso (Not TAbsender = "" Or Not Zielordner = "") Then
+                            dtVerteil.Rows.Add(Art, TBenutzer, Benutzer, TAbsender, AbsenderAlias, Zielordner, DvZielordner)
 
-                        ' File number 1 is also used by ReadKerioCfg, so the two must not run
-                        ' interleaved.
-                        FileOpen(1, KFile, OpenMode.Append)
-                        ' One rule per record: sender only, subject only, or both combined with
-                        ' allof. Each rule is named by its "#!1" line and ends with stop.
-                        If Not Zielordner = "" And TAbsender = "" Then
-                            PrintLine(1, "#!1 " & Benutzer)
-                            PrintLine(1, "if address :all :contains ""From"" """ & Zielordner & """ {")
-                            PrintLine(1, "  fileinto """ & DvZielordner & """;")
-                            PrintLine(1, "  stop;")
-                            PrintLine(1, "}")
-                            PrintLine(1, "")
-                        ElseIf Zielordner = "" And Not TAbsender = "" Then
-                            PrintLine(1, "#!1 " & Benutzer)
-                            PrintLine(1, "If header :contains ""Subject"" """ & TAbsender & """ {")
-                            PrintLine(1, "  fileinto """ & DvZielordner & """;")
-                            PrintLine(1, "  stop;")
-                            PrintLine(1, "}")
-                            PrintLine(1, "")
-                        ElseIf Not Zielordner = "" And Not TAbsender = "" Then
-                            PrintLine(1, "#!1 " & Benutzer)
-                            PrintLine(1, "if allof (address :all :contains ""From"" """ & Zielordner & _
-                                      """, header :contains ""Subject"" """ & TAbsender & """) {")
-                            PrintLine(1, "  fileinto """ & DvZielordner & """;")
-                            PrintLine(1, "  stop;")
-                            PrintLine(1, "}")
-                            PrintLine(1, "")
+                            ' Quotes and backslashes in the values are escaped for the sieve strings.
+                            TAbsender = Replace(Replace(TAbsender, "\", "\\"), """", "\""")
+                            Zielordner = Replace(Replace(Zielordner, "\", "\\"), """", "\""")
+                            ' File number 1 is also used by ReadKerioCfg, so the two must not run
+                            ' interleaved.
+                            FileOpen(1, KFile, OpenMode.Append)
+                            ' One rule per record: sender only, subject only, or both combined with
+                            ' allof. Each rule is named by its "#!1" line and ends with stop.
+                            If Not Zielordner = "" And TAbsender = "" Then
+                                PrintLine(1, "#!1 " & Benutzer)
+                                PrintLine(1, "if address :all :contains ""From"" """ & Zielordner & """ {")
+                                PrintLine(1, "  fileinto """ & DvZielordner & """;")
+                                PrintLine(1, "  stop;")
+                                PrintLine(1, "}")
+                                PrintLine(1, "")
+                            ElseIf Zielordner = "" And Not TAbsender = "" Then
+                                PrintLine(1, "#!1 " & Benutzer)
+                                PrintLine(1, "If header :contains ""Subject"" """ & TAbsender & """ {")
+                                PrintLine(1, "  fileinto """ & DvZielordner & """;")
+                                PrintLine(1, "  stop;")
+                                PrintLine(1, "}")
+                                PrintLine(1, "")
+                            ElseIf Not Zielordner = "" And Not TAbsender = "" Then
+                                PrintLine(1, "#!1 " & Benutzer)
+                                PrintLine(1, "if allof (address :all :contains ""From"" """ & Zielordner & _
+                                          """, header :contains ""Subject"" """ & TAbsender & """) {")
+                                PrintLine(1, "  fileinto """ & DvZielordner & """;")
+                                PrintLine(1, "  stop;")
+                                PrintLine(1, "}")
+                                PrintLine(1, "")
+                            End If
+                            FileClose(1)
                         End If
-                        FileClose(1)
-                    End If
+                    Catch ex As Exception
+                        ' A broken record is skipped with a notice; the user's other rules are still read.
+                        RichTextBox501.Text = RichTextBox501.Text & "Fehler beim Lesen der Verteilregel " & i + 1 & " von User " & TBenutzer & vbLf
+                    End Try
                 Next
             End If
         Catch ex As Exception
@@ -269,8 +276,10 @@ Partial Public Class dv2kerio
         ' Exactly one matching row is required; no match or several matches give "".
         If foundRow.GetUpperBound(0) = 0 AndAlso foundRow(0)(1) <> "" Then
             ' This strips the domain and switches to slashes, e.g. "dom\jdoe\Inbox\Projekte" gives
-            ' "jdoe/Inbox/Projekte".
-            Wert = Mid(foundRow(0)(1), Len(KerioDomain) + 2)
+            ' "jdoe/Inbox/Projekte". "#public\Service", one public folder for all domains, has no
+            ' domain and gives "#public/Service".
+            Wert = foundRow(0)(1)
+            If Not Wert.StartsWith("#public\") Then Wert = Mid(Wert, Len(KerioDomain) + 2)
             If InStr(Wert, "\") Then
                 Wert = Replace(Wert, "\", "/")
             End If
@@ -354,13 +363,14 @@ Partial Public Class dv2kerio
                 Content = fldEntry.Item("Content").Value
                 HTML = fldEntry.Item("HTML").Value
                 ' Only the part between <HTML> and </HTML> is kept. If a <BODY tag exists, only
-                ' the text after its closing ">" up to </BODY> is kept.
+                ' the text after its closing ">" up to </BODY> is kept. A missing closing tag keeps
+                ' the rest, and an empty HTML field stays empty.
                 HTML = Mid(HTML, InStr(UCase(HTML), "<HTML>") + 6)
-                HTML = Mid(HTML, 1, InStr(UCase(HTML), "</HTML>") - 1)
+                HTML = Mid(HTML, 1, InStr(UCase(HTML) & "</HTML>", "</HTML>") - 1)
                 If InStr(UCase(HTML), "<BODY") Then
                     HTML = Mid(HTML, InStr(UCase(HTML), "<BODY") + 5)
                     HTML = Mid(HTML, InStr(HTML, ">") + 1)
-                    HTML = Mid(HTML, 1, InStr(UCase(HTML), "</BODY>") - 1)
+                    HTML = Mid(HTML, 1, InStr(UCase(HTML) & "</BODY>", "</BODY>") - 1)
                 End If
                 dtTemplates.Rows.Add(Subject, Content, HTML)
             Next x
@@ -405,6 +415,8 @@ Partial Public Class dv2kerio
                         Content = Mid(Content, 1, InStr(Content, "</variable>") - 1)
                         Exit Do
                     End If
+                    ' Without the key the answer is "", not the last line read.
+                    Content = ""
                 Loop
                 FileClose(1)
             Catch ex As Exception

@@ -210,6 +210,7 @@ Partial Public Class dv2kerio
         Catch ex As Exception
             ' A line without a closing </variable> gives Mid a negative length, which throws and
             ' lands here, as does a missing or unreadable file.
+            FileClose(1)
             ParseError = True
         End Try
         If ParseError Then
@@ -260,6 +261,10 @@ Partial Public Class dv2kerio
                 Do While Not EOF(1)
                     FileLine = Trim(LineInput(1))
                     Counter = 0
+                    ' A line with fewer fields leaves the missing ones empty.
+                    NewName = ""
+                    NewFullname = ""
+                    NewMailAdr = ""
                     ' Each pass consumes one field. Field 1 is the name, field 2 the full name and
                     ' field 9 the addresses. The last field on a line is never visited, because no
                     ' ";" follows it.

@@ -245,14 +245,13 @@ Partial Public Class dv2kerio
                 ElseIf InStr(LCase(InString), "<table name=""relay"">") <> 0 Then
                     InRelay = True
                     ' Only the first relay row with a non-empty server name is used; later rows
-                    ' are ignored.
+                    ' are ignored. Without such a row the table is written empty.
                     If CheckBox236.Checked And dtSMTPRelay.Rows.Count > 0 Then
+                        PrintLine(2, "<table name=""Relay"">")
                         For Each row In dtSMTPRelay.Rows
-                            If row(0) <> "" And row(0) <> Nothing Then
+                            If Not IsDBNull(row(0)) AndAlso row(0) <> "" Then
                                 RichTextBox501.Text = RichTextBox501.Text & "Lege SMTP Relay Server an (deaktiviert)" & vbLf
 
-                                ' The opening tag is printed here, inside the loop, not before it.
-                                PrintLine(2, "<table name=""Relay"">")
                                 PrintLine(2, "  <variable name=""ServerName"">" & row(0) & "</variable>")
                                 PrintLine(2, "  <variable name=""ServerPort"">" & row(1) & "</variable>")
                                 PrintLine(2, "  <variable name=""AuthEnabled"">1</variable>")

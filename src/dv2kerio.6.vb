@@ -124,6 +124,8 @@ Partial Public Class dv2kerio
                         ' Compares the first column against the 8-character user ID taken from the
                         ' archive path.
                         If LCase(KerioUserRow(0)) = LCase(Mid(Path, 6, 8)) Then
+                            ' A user without addresses matches none, not those of the user before.
+                            dtMailTemp.Clear()
                             If KerioUserRow(3).ToString <> "" Then
                                 dtMailTemp.Reset()
                                 dtMailTemp.Columns.Add("Name", Type.GetType("System.String"))
@@ -196,7 +198,7 @@ Partial Public Class dv2kerio
                 p = Len(Path)
                 If Path <> "" Then
                     Select Case True
-                        Case Path.StartsWith("\address")
+                        Case Path = "\address", Path.StartsWith("\address\")
                             ' Matches only a whole segment, so a folder like "\addressbook" falls
                             ' through to Case Else. p is then set to the matched prefix length so
                             ' that the check below sees only the deeper levels. The cases that
@@ -205,27 +207,27 @@ Partial Public Class dv2kerio
                                 KerioPath = KerioPath & "\Contacts"
                                 p = 8
                             End If
-                        Case Path.StartsWith("\cal")
+                        Case Path = "\cal", Path.StartsWith("\cal\")
                             If p = 4 Or (p > 5 And Mid(Path, 5, 1) = "\") Then
                                 KerioPath = KerioPath & "\Calendar"
                                 p = 4
                             End If
-                        Case Path.StartsWith("\in")
+                        Case Path = "\in", Path.StartsWith("\in\")
                             If p = 3 Or (p > 4 And Mid(Path, 4, 1) = "\") Then
                                 KerioPath = KerioPath & "\INBOX"
                                 p = 3
                             End If
-                        Case Path.StartsWith("\out")
+                        Case Path = "\out", Path.StartsWith("\out\")
                             If p = 4 Or (p > 5 And Mid(Path, 5, 1) = "\") Then
                                 KerioPath = KerioPath & "\Sent Items"
                                 p = 4
                             End If
-                        Case Path.StartsWith("\system\drafts")
+                        Case Path = "\system\drafts", Path.StartsWith("\system\drafts\")
                             If p = 14 Or (p > 15 And Mid(Path, 15, 1) = "\") Then
                                 KerioPath = KerioPath & "\Drafts"
                                 p = 14
                             End If
-                        Case Path.StartsWith("\todo")
+                        Case Path = "\todo", Path.StartsWith("\todo\")
                             If p = 5 Or (p > 6 And Mid(Path, 6, 1) = "\") Then
                                 KerioPath = KerioPath & "\Tasks"
                                 p = 5

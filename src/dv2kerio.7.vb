@@ -1128,6 +1128,9 @@ Partial Public Class dv2kerio
                                                 ' contact photo.
                                                 AnhangVar = AddressItem.Attachments.Item(0).FileName
 
+                                                ' A photo file that is missing gives an empty part,
+                                                ' not the photo of the contact before.
+                                                buffer = New Byte() {}
                                                 If File.Exists(AddressItem.Attachments.Item(0)._Path) Then
                                                     buffer = File.ReadAllBytes(AddressItem.Attachments.Item(0)._Path)
                                                 ElseIf DvArchive.Packed Then

@@ -139,8 +139,8 @@ Partial Public Class dv2kerio
 
         ' lesen david.usr
         Try
-            ' An exception in any of these empty Catch blocks stops parsing the rest of that
-            ' file. Rows added before it are kept.
+            ' An exception stops parsing the rest of that file, and its Catch block says so in
+            ' the log. Rows added before it are kept.
             If System.IO.File.Exists(DvRoot & "\code\david.usr") Then
                 ' Every file is copied over the same .\tmp\david.tmp relative to the current
                 ' directory, which is deleted at the end. If .\tmp is missing, FileCopy throws
@@ -322,6 +322,7 @@ Partial Public Class dv2kerio
                 Next m
             End If
         Catch ex As Exception
+            RichTextBox501.Text = RichTextBox501.Text & "Fehler beim Lesen von DAVID.USR" & vbLf
         End Try
 
 
@@ -442,6 +443,7 @@ Partial Public Class dv2kerio
             End If
 
         Catch ex As Exception
+            RichTextBox501.Text = RichTextBox501.Text & "Fehler beim Lesen von DAVID.RDF" & vbLf
         End Try
 
         Try
@@ -463,13 +465,14 @@ Partial Public Class dv2kerio
                     dvVal = Mid(Mid(convword, m * 900 + 1, m * 900 + 900), 26, 250)
                     If convword2 <> "" And Mid(convword2, m + 1, 1) <> Chr(1) Then
                         ReadDvVerteil(dvVal)
-                    Else
+                    ElseIf convword2 = "" Then
                         ReadDvVerteil(dvVal)
                     End If
                 Next m
 
             End If
         Catch ex As Exception
+            RichTextBox501.Text = RichTextBox501.Text & "Fehler beim Lesen von DISTRIB.DAT" & vbLf
         End Try
 
         'Archive von einschlägigen Usern auswerten
@@ -491,6 +494,7 @@ Partial Public Class dv2kerio
             End If
 
         Catch ex As Exception
+            RichTextBox501.Text = RichTextBox501.Text & "Fehler beim Lesen von ARCHIVE.URT" & vbLf
         End Try
 
         Try
@@ -516,6 +520,7 @@ Partial Public Class dv2kerio
                 End If
             End If
         Catch ex As System.Exception
+            RichTextBox501.Text = RichTextBox501.Text & "Fehler beim Lesen von POSTMAN.DAT" & vbLf
         End Try
 
         Try
@@ -535,6 +540,7 @@ Partial Public Class dv2kerio
                 Next m
             End If
         Catch ex As Exception
+            RichTextBox501.Text = RichTextBox501.Text & "Fehler beim Lesen von POSTMAN.FWD" & vbLf
         End Try
 
         Try

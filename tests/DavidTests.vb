@@ -25,6 +25,11 @@ Public Class DavidTests
         Assert.Equal(1, Form.GesamtUser)
         Assert.Equal(1, Form.GesamtUserDel)
         Assert.Equal({"beispiel.de", "beispiel.com"}, Form.ComboBox221.Items.Cast(Of String).ToArray())
+
+        ' A file that can't be read is named in the log.
+        Directory.Delete(Work & "/tmp")
+        Restart()
+        Assert.Contains("Fehler beim Lesen von DAVID.USR", Log)
     End Sub
 
     <Fact>
@@ -63,7 +68,10 @@ Public Class DavidTests
                            Concat(Tagged(900, header, Chr(1) & "ohne-at", Chr(3) & service)).
                            Concat(Tagged(900, header, Chr(1) & "fremd@beispiel.de", Chr(3) & "\\anderer\david\archive\service")).ToArray())
         Directory.CreateDirectory(Site & "/code/database")
-        File.WriteAllBytes(Site & "/code/database/distrib.dat", Tagged(900, header, Chr(1) & "lager@beispiel.de", Chr(2) & "Lager", Chr(3) & service))
+        File.WriteAllBytes(Site & "/code/database/distrib.dat", Tagged(900, header, Chr(1) & "lager@beispiel.de", Chr(2) & "Lager", Chr(3) & service).
+                           Concat(Tagged(900, header, Chr(1) & "alt@beispiel.de", Chr(2) & "Alt", Chr(3) & service)).ToArray())
+        ' distrib.del marks the second list as deleted.
+        File.WriteAllBytes(Site & "/code/database/distrib.del", {0, 1})
         Directory.CreateDirectory(Site & "/archive/common")
         File.WriteAllBytes(Site & "/archive/common/archive.urt", Tagged(725, Chr(0) & Chr(0) & "Anfragen" & New String(Chr(0), 128), Chr(2) & "anfrage@beispiel.de", Chr(1) & service))
         InstallKerio(KerioCfg("beispiel.de"))
@@ -93,7 +101,10 @@ Public Class DavidTests
         File.WriteAllBytes(Site & "/archive/user/00000001/in/archive.urt",
                            Rule("Lieferant", Chr(2) & "vertrieb@lieferant.de", Chr(1) & user & "\in\projekte").
                            Concat(Rule("Rechnungen", Chr(2) & "Rechnung", Chr(1) & DvRoot & "\archive\service")).
+                           Concat(New Byte(724) {}).
                            Concat(Rule("Chef", Chr(2) & "chef@beispiel.de", Chr(3) & "Projekt", Chr(1) & user & "\in\projekte")).
+                           Concat(Rule("Mahnung", Chr(4) & "Mahnung", Chr(1) & user & "\in\projekte")).
+                           Concat(Rule("Zitat", Chr(2) & "Re: ""Angebot"" \ 2020", Chr(1) & user & "\in\projekte")).
                            Concat(Rule("Werbung", Chr(2) & "werbung@spam.de", Chr(1) & user & "\system\trash")).
                            Concat(Rule("Ohne Ziel", Chr(2) & "x@y.de")).ToArray())
         InstallKerio(KerioCfg("beispiel.de"))
@@ -108,9 +119,22 @@ Public Class DavidTests
                       "If header :contains ""Subject"" ""Rechnung"" {", "  fileinto ""Public Folders/Service"";", "  stop;", "}", "",
                       "#!1 Chef",
                       "if allof (address :all :contains ""From"" ""chef@beispiel.de"", header :contains ""Subject"" ""Projekt"") {", "  fileinto ""INBOX/Eingang/Projekte"";", "  stop;", "}", "",
+                      "#!1 Mahnung",
+                      "If header :contains ""Subject"" ""Mahnung"" {", "  fileinto ""INBOX/Eingang/Projekte"";", "  stop;", "}", "",
+                      "#!1 Zitat",
+                      "If header :contains ""Subject"" ""Re: \""Angebot\"" \\ 2020"" {", "  fileinto ""INBOX/Eingang/Projekte"";", "  stop;", "}", "",
                       "#!1 Werbung",
                       "if address :all :contains ""From"" ""werbung@spam.de"" {", "  fileinto ""Junk E-mail"";", "  stop;", "}", ""},
                      File.ReadAllLines(Kerio & "/store/mail/beispiel.de/max.muster/filter.siv"))
+        ' The empty record is skipped with a notice, the rules after it stay.
+        Assert.Contains("Fehler beim Lesen der Verteilregel 3 von User 00000001", Log)
+
+        ' With one public folder for all domains the public target stays.
+        Form.CheckBox231.Checked = True
+        Run("Button304_Click", Nothing, EventArgs.Empty)
+        WaitForScan()
+        Run("CreateMigrationJob")
+        Assert.Contains("  fileinto ""Public Folders/Service"";", File.ReadAllLines(Kerio & "/store/mail/beispiel.de/max.muster/filter.siv"))
     End Sub
 
     <Fact>

@@ -26,10 +26,19 @@ Public Class KerioTests
 
         ' An export users.csv in the Kerio program folder: the addresses after the first one.
         File.WriteAllLines(Kerio & "/users.csv", {"Name;Fullname;3;4;5;6;7;8;Adressen;10",
-                                                  "erika;Erika Eins;3;4;5;6;7;8;""erika@beispiel.de,ee@beispiel.de,eins@beispiel.de"";10"})
+                                                  "erika;Erika Eins;3;4;5;6;7;8;""erika@beispiel.de,ee@beispiel.de,eins@beispiel.de"";10",
+                                                  "hans;Hans Zwei;3"})
         Run("ReadKerioUserExport")
         Assert.DoesNotContain("Fehler beim Lesen des Kerio Benutzerexports", Log)
         Assert.Equal({"erika", "beispiel.de", "Erika Eins", "ee@beispiel.de;eins@beispiel.de"}, KerioUsers.Rows(0).ItemArray.Take(4).Select(Function(v) CStr(v)).ToArray())
+        ' A line with fewer fields has no addresses, not those of the line before.
+        Assert.Equal({"hans", "beispiel.de", "Hans Zwei", ""}, KerioUsers.Rows(1).ItemArray.Take(4).Select(Function(v) CStr(v)).ToArray())
+
+        ' A users.cfg line without its closing tag is an error, and the file is closed again.
+        File.WriteAllText(Kerio & "/users.cfg", UsersCfg.Replace("Max Muster</variable>", "Max Muster"))
+        Run("ReadKerioUser")
+        Assert.Contains("Fehler beim Lesen der Kerio Benutzerdaten", Log)
+        Assert.Equal("1", Run("ReadKerioCfg", "Misc", "PublicFoldersPerDomain"))
     End Sub
 
     <Fact>
@@ -39,6 +48,7 @@ Public Class KerioTests
         Assert.Equal(Kerio & "/store", Run("ReadKerioCfg", "Directories", "StoreDir"))
         ' The first line with the key after the section header counts, even in a later section.
         Assert.Equal("1", Run("ReadKerioCfg", "Domain", "PublicFoldersPerDomain"))
+        Assert.Equal("", Run("ReadKerioCfg", "Misc", "Fehlt"))
         File.Delete(Kerio & "/mailserver.cfg")
         Assert.Equal("", Run("ReadKerioCfg", "Misc", "PublicFoldersPerDomain"))
     End Sub

@@ -48,6 +48,8 @@ Public Class MigrationTests
 
     <Fact>
     Public Sub MigrationWritesTheArchivesIntoTheKerioStore()
+        File.WriteAllText(Site & "/archive/user/00000001/address/00000002", "Type: 1" & vbLf & "StatusTime: 02.07.2020 12:00:00" & vbLf & "LastName: Ohnefoto" & vbLf & "Attachments: fehlt.png" & vbLf)
+        File.AppendAllText(Site & "/archive/user/00000001/address/archive.dat", "00000002" & vbLf)
         PrepareMigration()
         Run("Button404_Click", Nothing, EventArgs.Empty)
         Dim box As String = "beispiel.de/max.muster/"
@@ -60,6 +62,9 @@ Public Class MigrationTests
         Assert.Contains("FN:Dr. Erika M. Mustermann", Eml(box & "Contacts", 1))
         Assert.Contains("CATEGORIES:Kunde;Privat;VIP", Eml(box & "Contacts", 1))
         Assert.Contains("Content-Type: image/png; name=""foto.png""", Eml(box & "Contacts", 1))
+        ' A contact whose photo file is missing gets an empty photo, not the one before.
+        Assert.Contains("FN:Ohnefoto", Eml(box & "Contacts", 2))
+        Assert.DoesNotContain(Base64("archive/user/00000001/address/00000001.$00"), Eml(box & "Contacts", 2).Replace(vbCrLf, ""))
         Assert.Contains("SUMMARY:Teambesprechung", Eml(box & "Calendar", 1))
         Assert.Contains("STATUS:IN-PROCESS", Eml(box & "Tasks", 1))
         Assert.Contains("Subject: Entwurf Rundschreiben", Eml(box & "Drafts", 1))
@@ -84,6 +89,8 @@ Public Class MigrationTests
 
     <Fact>
     Public Sub MigrationJobChoosesTheTargetFolders()
+        Directory.CreateDirectory(Site & "/archive/user/00000001/intern")
+        File.WriteAllText(Site & "/archive/user/00000001/intern/archive.inf", "DisplayName: Intern" & vbLf)
         PrepareMigration()
         Run("CreateMigrationJob")
         Dim job = CType(Member("dtMigrate"), DataTable).Rows.Cast(Of DataRow).GroupBy(Function(r) CStr(r(0))).ToDictionary(Function(g) g.Key, Function(g) CStr(g.First()(1)))
@@ -95,15 +102,18 @@ Public Class MigrationTests
         Assert.Equal(box & "Tasks", job("user\00000001\todo"))
         Assert.Equal(box & "Drafts", job("user\00000001\system\drafts"))
         Assert.Equal(box & "Privat", job("user\00000001\privat"))
+        Assert.Equal(box & "Intern", job("user\00000001\intern"))
         Assert.Equal("beispiel.de\#public\Benutzer\Erika Eins\INBOX", job("user\00000002\in"))
         Assert.Equal("beispiel.de\#public\Service", job("service"))
 
-        ' One public folder for all domains.
+        ' One public folder for all domains; a user without addresses matches no Kerio user.
         Form.CheckBox231.Checked = True
+        CType(Member("dtUser"), DataTable).Rows(1)(3) = ""
         Run("Button304_Click", Nothing, EventArgs.Empty)
         WaitForScan()
         Run("CreateMigrationJob")
         Assert.Contains(CType(Member("dtMigrate"), DataTable).Rows.Cast(Of DataRow), Function(r) r(0) = "service" AndAlso r(1) = "#public\Service")
+        Assert.Contains(CType(Member("dtMigrate"), DataTable).Rows.Cast(Of DataRow), Function(r) r(0) = "user\00000002\in" AndAlso r(1) = "#public\Benutzer\Erika Eins\INBOX")
     End Sub
 
     <Fact>

@@ -4,11 +4,14 @@ Public Class TemplateTests
 
     <Fact>
     Public Sub NextReadsTheDavidTemplates()
+        ' A text template without an HTML field.
+        File.WriteAllText(Site & "/archive/resource/template/00000002", "Type: 2" & vbLf & "Subject: Nur Text" & vbLf & vbLf & "Gruß")
+        File.AppendAllText(Site & "/archive/resource/template/archive.dat", "00000002" & vbLf)
         Start()
         Run("Button103_Click", Nothing, EventArgs.Empty)
         Assert.True(Form.TabPage2.Enabled)
         Assert.Same(Form.TabPage2, Form.TabControl1.SelectedTab)
-        Assert.Equal(1, Form.dtTemplates.Rows.Count)
+        Assert.Equal({"Nur Text", "Gruß", ""}, Form.dtTemplates.Rows(1).ItemArray)
         Assert.Equal("Signatur", Form.dtTemplates.Rows(0)(0))
         Assert.StartsWith("Mit freundlichen Grüßen" & vbCrLf & "%(Benutzer Name)", CStr(Form.dtTemplates.Rows(0)(1)))
         Assert.Equal("<p>Mit freundlichen Grüßen<br>%(Benutzer Name)<br>%(Benutzer Titel)<br>Tel. %(Benutzer Tel.)</p>", Form.dtTemplates.Rows(0)(2))
@@ -34,6 +37,12 @@ Public Class TemplateTests
         Form.CheckBox233.Checked = True
         Run("SaveKerioCfg")
         Assert.Contains("<variable name=""Footer"">html:&lt;p&gt;Mit freundlichen Grüßen", File.ReadAllText(Kerio & "/mailserver.cfg"))
+
+        ' Closed with the window button, the dialog opens again.
+        Run("Button203_Click", Nothing, EventArgs.Empty)
+        Match.Close()
+        Run("Button203_Click", Nothing, EventArgs.Empty)
+        Assert.True(Match.Visible)
     End Sub
 
     <Fact>
