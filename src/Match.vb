@@ -37,7 +37,7 @@ Public Class Match
         If WebBrowser101.DocumentText <> "" Then
             ' The preview is written with tags around it, then opened by the program registered
             ' for .html files. Opening errors only show a message.
-            FileOpen(8, ".\tmp\template.html", OpenMode.Output)
+            FileOpen(8, Application.StartupPath & "\tmp\template.html", OpenMode.Output)
             PrintLine(8, "<HTML>")
             PrintLine(8, WebBrowser101.DocumentText)
             PrintLine(8, "</HTML>")

@@ -150,6 +150,7 @@ Partial Public Class dv2kerio
                 For i = 0 To CInt(Len(Content) / 725) - 1
                     Try
                         KAbsender = ""
+                        AbsenderAlias = ""
                         Empfaenger = ""
                         Absender = ""
                         Zielordner = ""
@@ -420,7 +421,7 @@ Partial Public Class dv2kerio
                 Loop
                 FileClose(1)
             Catch ex As Exception
-
+                FileClose(1)
             End Try
         End If
         ReadKerioCfg = Content

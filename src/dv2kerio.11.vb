@@ -189,10 +189,13 @@ Partial Public Class dv2kerio
                             FileLine = Mid(FileLine, InStr(LCase(FileLine), VarGuid) + Len(VarGuid))
                             NewGuid = Mid(FileLine, 1, InStr(FileLine, "</variable>") - 1)
                         ElseIf FileLine = "</listitem>" Then
-                            ' Only an exact "</listitem>" commits a row. Resetting MailAdrList
-                            ' afterwards keeps one user's addresses out of the next user's row.
+                            ' Only an exact "</listitem>" commits a row. Resetting MailAdrList,
+                            ' NewFullname and NewGuid afterwards keeps one user's values out of the
+                            ' next user's row.
                             dtKerioUser.Rows.Add(NewName, NewDomain, NewFullname, MailAdrList, NewGuid)
                             MailAdrList = Nothing
+                            NewFullname = ""
+                            NewGuid = ""
                         ElseIf FileLine = "</list>" Then
                             ' The first exact "</list>" after the User tag ends the read, so later
                             ' lists in the file are never parsed.

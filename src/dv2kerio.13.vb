@@ -79,17 +79,19 @@ Partial Public Class dv2kerio
                         For Each row In dtGrab.Rows
                             PrintLine(2, "  <listitem>")
 
-                            PrintLine(2, "    <variable name=""User"">" & row(4) & "</variable>")
+                            ' The account name is escaped as the footer below.
+                            RowStr = Replace(Replace(Replace(row(4), "&", "&amp;"), "<", "&lt;"), ">", "&gt;")
+                            PrintLine(2, "    <variable name=""User"">" & RowStr & "</variable>")
                             PrintLine(2, "    <variable name=""Server"">" & row(0) & "</variable>")
                             PrintLine(2, "    <variable name=""Port"">" & row(1) & "</variable>")
                             PrintLine(2, "    <variable name=""SslMode"">0</variable>")
-                            PrintLine(2, "    <variable name=""Mbox"">" & row(4) & "</variable>")
+                            PrintLine(2, "    <variable name=""Mbox"">" & RowStr & "</variable>")
                             PrintLine(2, "    <variable name=""Auth_type"">0</variable>")
                             PrintLine(2, "    <variable name=""Password""></variable>")
                             PrintLine(2, "    <variable name=""Max_msgcount"">0</variable>")
                             PrintLine(2, "    <variable name=""Max_msgsize"">0</variable>")
                             PrintLine(2, "    <variable name=""DropDuplicates"">0</variable>")
-                            PrintLine(2, "    <variable name=""Description"">" & row(4) & "</variable>")
+                            PrintLine(2, "    <variable name=""Description"">" & RowStr & "</variable>")
                             PrintLine(2, "    <variable name=""Enabled"">1</variable>") 'Kerio2 422x hat unsere Abholung deaktiviert ausgeliefert
                             PrintLine(2, "    <variable name=""Guid"">" & System.Guid.NewGuid.ToString & "</variable>")
                             PrintLine(2, "    <variable name=""LeaveOnServerEnabled"">0</variable>")
@@ -283,6 +285,7 @@ Partial Public Class dv2kerio
 
         Catch egen5 As Exception
             ' Any failure ends here, including a missing configuration file.
+            FileClose(1, 2)
             RichTextBox501.Text = RichTextBox501.Text & "Fehler beim Speichern der Kerio Konfiguration. Zugriffsrechte?" & vbLf
             Return
         End Try
@@ -306,7 +309,7 @@ Partial Public Class dv2kerio
             Try
                 ' The copy is taken first so the original content can be restored after the write
                 ' test.
-                File.Copy(KerioPrg & Filename, strFileName) ' Test schreibrechte
+                File.Copy(KerioPrg & Filename, strFileName, True) ' Test schreibrechte
 
                 ' Appending a blank line proves write access, and copying the temporary file back
                 ' with overwrite removes that line again. File number 2 is closed before

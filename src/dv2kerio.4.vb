@@ -292,13 +292,14 @@ Partial Public Class dv2kerio
         'Finde Kerio Connect Folder Link : SW Reg.
         Try
             RichTextBox501.Text = RichTextBox501.Text & "Suche Kerio Connect via Registry (Software)" & vbLf
-            ' Only a missing key raises an exception and reaches the service-key fallback. An
-            ' existing key with an empty InstallPath does not.
+            ' A missing key, or a key with an empty InstallPath, raises an exception and reaches
+            ' the service-key fallback.
             reg = My.Computer.Registry.LocalMachine.OpenSubKey("Software\Kerio\Mailserver")
             KerioPrg = reg.GetValue("InstallPath", "")
             If KerioPrg <> "" And Strings.Right(KerioPrg, 1) = "\" Then
                 KerioPrg = Mid(KerioPrg, 1, Len(KerioPrg) - 1) 'delete last \
             End If
+            If KerioPrg = "" Then Throw New Exception("InstallPath")
 
         Catch ex As Exception
             Try 'Finde Kerio Connect Folder Link: SYS Reg.

@@ -902,7 +902,7 @@ Partial Public Class dv2kerio
                                     If My.Computer.FileSystem.GetFileInfo(DvText).Length = 0 Then
                                         FileClose(2)
 
-                                        CounterVar = CounterVar - 1
+                                        emlMID = emlMID - 1
 
                                         ' The log path is shortened to start at the user's archive
                                         ' id.

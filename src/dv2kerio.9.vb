@@ -376,14 +376,18 @@ Partial Public Class dv2kerio
                 ' Entries containing ", STARTUP=" are skipped. Only lines ending in CRLF are
                 ' parsed, so a last line without CRLF is ignored.
                 If InStr(sBuf, ", STARTUP=") = 0 Then
+                    ' Each entry starts without the user that the folder loop above or the entry
+                    ' before left in these two.
+                    sGrabName = ""
+                    UserID = ""
                     While InStr(sBuf, vbCrLf) <> 0
                         ' The line is lower-cased before its value is taken, so server and
                         ' user names are stored in lower case.
                         sTmp = Trim(LCase(Mid(sBuf, 1, InStr(sBuf, vbCrLf) - 1)))
                         sBuf = Mid(sBuf, InStr(sBuf, vbCrLf) + 2)
 
-                        ' Values are not cleared between entries, so a key missing from one
-                        ' entry keeps the value from the one before it.
+                        ' The other values are not cleared between entries, so a key missing
+                        ' from one entry keeps the value from the one before it.
                         Select Case True
                             Case sTmp.StartsWith("servername=")
                                 Server = Mid(sTmp, 12)
