@@ -15,25 +15,24 @@ Partial Public Class dv2kerio
             Dim DvFields As DvApi32.Fields
             Dim emlPathFileName As String
             Dim emlLine As String
-            Dim DvPath As String
             Dim DvText As String
             Dim emlDate As Date
-            Dim DvStatus As Integer
+            Dim DvDisplayType As Integer
             Dim DvDisplayName As String
             Dim WriteAdr As Boolean
             Dim emlUID As Integer
             Dim emlMID As Integer
-            Dim DvTel As Integer
+            Dim FolderTime As Integer
             Dim Counter As Integer
             Dim CounterVar As Integer
-            Dim CounterFlag As Boolean
+            Dim Skipped As Boolean
             Dim CalItem As DvApi32.CalendarItem
-            Dim emlContentTypeVar As Boolean
+            Dim UnknownType As Boolean
             Dim DvLine As String
             Dim DvLineVar As String
             Dim DvLineSub As String
-            Dim DvLineDummy As String
-            Dim DvUserDummy As String
+            Dim KerioFolder As String
+            Dim DvArchiveID As String
             Dim AddressBook As DvApi32.AddressBook
             Dim AddressItem As DvApi32.AddressItem
             Dim Fehler As Integer
@@ -45,7 +44,6 @@ Partial Public Class dv2kerio
             Dim AnhangBoundary As String
             Dim DvArchiveTemp As DvApi32.Archive = Nothing
             Dim DvTempFileName As String
-            Dim allDirectories As Integer
             Dim MailItemFileName As String
             Dim DvGesamt As Integer
             Dim DvGesamtObj As Integer
@@ -94,31 +92,30 @@ Partial Public Class dv2kerio
 
                 ' Column 0 is the archive id below "\archive", column 1 is the target folder below
                 ' "\mail".
-                DvUserDummy = Dvrow(0)
-                DvLineDummy = Dvrow(1)
-                allDirectories = Dvrow(2)
+                DvArchiveID = Dvrow(0)
+                KerioFolder = Dvrow(1)
 
                 ' 13 is the length of "\mail\" (6) plus "\#msgs\" (7). A folder that fails this
                 ' check gets only a depth error, and none of its items are exported.
-                If Len(KerioMail) + Len(DvLineDummy) + 13 <= 248 Then ' + "\mail\" + "\#msgs\" + lfdNummer + ".eml"
+                If Len(KerioMail) + Len(KerioFolder) + 13 <= 248 Then ' + "\mail\" + "\#msgs\" + lfdNummer + ".eml"
 
                     'Rückverfolgen und Verzeichnisse anlegen falls erforderlich
-                    If Directory.Exists(KerioMail & "\mail\" & DvLineDummy) = False Then
+                    If Directory.Exists(KerioMail & "\mail\" & KerioFolder) = False Then
                         ' A new target folder gets its "#assoc" and "#msgs" subfolders. Its own
                         ' status.fld is written after the items.
-                        Directory.CreateDirectory(KerioMail & "\mail\" & DvLineDummy)
-                        Directory.CreateDirectory(KerioMail & "\mail\" & DvLineDummy & "\#assoc")
-                        Directory.CreateDirectory(KerioMail & "\mail\" & DvLineDummy & "\#msgs")
+                        Directory.CreateDirectory(KerioMail & "\mail\" & KerioFolder)
+                        Directory.CreateDirectory(KerioMail & "\mail\" & KerioFolder & "\#assoc")
+                        Directory.CreateDirectory(KerioMail & "\mail\" & KerioFolder & "\#msgs")
 
                         ' Public user folders also need their two parent levels set up as folders
                         ' with a status.fld.
-                        If InStr(LCase(DvLineDummy), "#public\benutzer\") <> 0 Then
+                        If InStr(LCase(KerioFolder), "#public\benutzer\") <> 0 Then
                             ' "#public\benutzer\" is 17 characters, so taking InStr + 15
                             ' characters keeps the prefix up to "#public\benutzer" without the
                             ' trailing backslash. For example, "#public\Benutzer\Team\Inbox" gives
                             ' "#public\Benutzer". Only the search is lowercased; the slice keeps
                             ' the original case.
-                            DvLineVar = Mid(DvLineDummy, 1, InStr(LCase(DvLineDummy), "#public\benutzer\") + 15)
+                            DvLineVar = Mid(KerioFolder, 1, InStr(LCase(KerioFolder), "#public\benutzer\") + 15)
                             If Directory.Exists(KerioMail & "\mail\" & DvLineVar & "\#msgs") = False Then
                                 Directory.CreateDirectory(KerioMail & "\mail\" & DvLineVar & "\#assoc")
                                 Directory.CreateDirectory(KerioMail & "\mail\" & DvLineVar & "\#msgs")
@@ -129,8 +126,8 @@ Partial Public Class dv2kerio
                                 ' V is the folder's creation time in UTC seconds since 1970, as 8
                                 ' hex digits. For example, 1500000000 seconds is written as
                                 ' "V59682f00". A new parent folder starts with U00000001 and M0.
-                                DvTel = CInt((Directory.GetCreationTime(KerioMail & "\" & "mail" & "\" & DvLineVar).ToUniversalTime - New DateTime(1970, 1, 1, 0, 0, 0)).TotalSeconds())
-                                PrintLine(2, "V" & Strings.Right("00000000" & Convert.ToString(DvTel, 16), 8))
+                                FolderTime = CInt((Directory.GetCreationTime(KerioMail & "\" & "mail" & "\" & DvLineVar).ToUniversalTime - New DateTime(1970, 1, 1, 0, 0, 0)).TotalSeconds())
+                                PrintLine(2, "V" & Strings.Right("00000000" & Convert.ToString(FolderTime, 16), 8))
                                 PrintLine(2, "U" & "00000001")
                                 PrintLine(2, "M0")
                                 PrintLine(2, "WIPF.Note")
@@ -141,7 +138,7 @@ Partial Public Class dv2kerio
                             ' cut at the next backslash keeps one folder level. For example,
                             ' "#public\Benutzer\Team\Inbox" becomes "#public\Benutzer\Team". Both
                             ' parent levels get their own status.fld if they have none yet.
-                            DvLineSub = Mid(DvLineDummy, Len(DvLineVar) + 2)
+                            DvLineSub = Mid(KerioFolder, Len(DvLineVar) + 2)
                             If InStr(DvLineSub, "\") <> 0 Then
                                 DvLineSub = Mid(DvLineSub, 1, InStr(DvLineSub, "\") - 1)
                             End If
@@ -156,8 +153,8 @@ Partial Public Class dv2kerio
                                 PrintLine(2, (Guid.NewGuid.ToString))
                                 ' This uses the same V, U and M layout as the parent folder's
                                 ' status.fld above.
-                                DvTel = CInt((Directory.GetCreationTime(KerioMail & "\" & "mail" & "\" & DvLineSub).ToUniversalTime - New DateTime(1970, 1, 1, 0, 0, 0)).TotalSeconds())
-                                PrintLine(2, "V" & Strings.Right("00000000" & Convert.ToString(DvTel, 16), 8))
+                                FolderTime = CInt((Directory.GetCreationTime(KerioMail & "\" & "mail" & "\" & DvLineSub).ToUniversalTime - New DateTime(1970, 1, 1, 0, 0, 0)).TotalSeconds())
+                                PrintLine(2, "V" & Strings.Right("00000000" & Convert.ToString(FolderTime, 16), 8))
                                 PrintLine(2, "U" & "00000001")
                                 PrintLine(2, "M0")
                                 PrintLine(2, "WIPF.Note")
@@ -169,8 +166,8 @@ Partial Public Class dv2kerio
                     End If
 
                     'status.fld aus dem Kerio-Mailverzeichnis auslesen
-                    If CheckBox232.Checked = False And File.Exists(KerioMail & "\mail\" & DvLineDummy & "\status.fld") Then
-                        FileOpen(2, KerioMail & "\mail\" & DvLineDummy & "\status.fld", OpenMode.Input)
+                    If CheckBox232.Checked = False And File.Exists(KerioMail & "\mail\" & KerioFolder & "\status.fld") Then
+                        FileOpen(2, KerioMail & "\mail\" & KerioFolder & "\status.fld", OpenMode.Input)
                         While Not EOF(2)
                             DvText = LineInput(2)
                             If Mid(DvText, 1, 1) = "U" Then
@@ -191,41 +188,39 @@ Partial Public Class dv2kerio
                         emlMID = 0
                     End If
 
-                    DvArchive = dvAcc.ArchiveFromID(DvRoot & "\archive\" & DvUserDummy)
+                    DvArchive = dvAcc.ArchiveFromID(DvRoot & "\archive\" & DvArchiveID)
 
                     DvDisplayName = DvArchive.DisplayName
 
-                    DvStatus = DvArchive.DisplayType
+                    DvDisplayType = DvArchive.DisplayType
                     ' Mid from character 14 only matches when exactly 8 characters follow "user\".
                     ' For example, "user\abcdefgh\cal" gives "\cal". The override applies only
                     ' while DisplayType is 0.
-                    If DvStatus = 0 And Mid(LCase(DvUserDummy), 1, 5) = "user\" Then
-                        If Mid(LCase(DvUserDummy), 14) = "\address" Then
-                            DvStatus = 4
-                        ElseIf Mid(LCase(DvUserDummy), 14) = "\cal" Then
-                            DvStatus = 6
-                        ElseIf Mid(LCase(DvUserDummy), 14) = "\todo" Then
-                            DvStatus = 10
+                    If DvDisplayType = 0 And Mid(LCase(DvArchiveID), 1, 5) = "user\" Then
+                        If Mid(LCase(DvArchiveID), 14) = "\address" Then
+                            DvDisplayType = 4
+                        ElseIf Mid(LCase(DvArchiveID), 14) = "\cal" Then
+                            DvDisplayType = 6
+                        ElseIf Mid(LCase(DvArchiveID), 14) = "\todo" Then
+                            DvDisplayType = 10
                         End If
                     End If
-
-                    DvPath = DvArchive.FullPath
 
                     DvMessageItems = DvArchive.AllItems
                     AddressBook = DvArchive.AddressBook
 
-                    ShowStatus(DvGesamtObj, DvUserDummy, DvDisplayName)
+                    ShowStatus(DvGesamtObj, DvArchiveID, DvDisplayName)
 
                     If DvArchive.AllItems.Count > 0 Then
 
-                        Dim cView_cache As Integer ' Eine Cache-Variable
-                        cView_cache = DvGesamtObj
+                        Dim StartProgress As Integer
+                        StartProgress = DvGesamtObj
 
                         For Counter = 0 To DvArchive.AllItems.Count - 1
 
                             ' Progress continues from the value reached by earlier archives. For
                             ' example, a start of 10, counter 500 and GesamtObj 2000 give 35.
-                            DvGesamtObj = Int(cView_cache + (Counter / GesamtObj) * 100)
+                            DvGesamtObj = Int(StartProgress + (Counter / GesamtObj) * 100)
 
                             ShowStatus(DvGesamtObj, "", "")
 
@@ -240,7 +235,7 @@ Partial Public Class dv2kerio
                             ' The file name is emlUID + CounterVar as 8 lowercase hex digits. For
                             ' example, emlUID &H1A and CounterVar 3 give "0000001d.eml". The U
                             ' line written after the loop continues from this numbering.
-                            emlPathFileName = KerioMail & "\mail\" & DvLineDummy & "\#msgs\" & Strings.Right("00000000" & Convert.ToString(emlUID + CounterVar, 16), 8) & ".eml"
+                            emlPathFileName = KerioMail & "\mail\" & KerioFolder & "\#msgs\" & Strings.Right("00000000" & Convert.ToString(emlUID + CounterVar, 16), 8) & ".eml"
 
                             Try
                                 ' Type 1 entries are handled through AddressBook.Item(Counter),
@@ -253,12 +248,12 @@ Partial Public Class dv2kerio
                                     DvMessageItem = DvArchive.GetArchiveEntryByID(DvMessageItems.Item(Counter)._ID)
                                     DvFields = DvMessageItem.Fields
 
-                                    CounterFlag = False
+                                    Skipped = False
 
                                     ' Items whose file lies outside this user's archive folder are
                                     ' skipped as errlog, follow-up or link entries, unless Filter
                                     ' is off.
-                                    If LCase(DvFields.Item("FileName").Value).StartsWith(LCase(DvRoot & "\archive\" & DvUserDummy)) Or Not Filter Then
+                                    If LCase(DvFields.Item("FileName").Value).StartsWith(LCase(DvRoot & "\archive\" & DvArchiveID)) Or Not Filter Then
                                         emlDate = DvFields.Item("StatusTime").Value
                                         DvText = DvMessageItem.Type.ToString + "," + Mid(DvFields.Item("FileName").Value, Len(DvRoot) + 10) + "," + DvFields.Item("StatusTime").Value + "," + DvFields.Item("SRFrom").Value + "," + DvFields.Item("RoutingID").Value + "," + Str(DvMessageItem.Type) + "," + DvFields.Item("Subject").Value
 
@@ -782,7 +777,7 @@ Partial Public Class dv2kerio
                                                 Else
                                                     ' Any other type is reported as an unknown object
                                                     ' once the file has been closed.
-                                                    emlContentTypeVar = True
+                                                    UnknownType = True
                                                 End If       'Content Type
 
                                                 Try
@@ -805,27 +800,27 @@ Partial Public Class dv2kerio
 
                                         ' The flag is reset so the next item is not reported as
                                         ' unknown too.
-                                        If emlContentTypeVar Then
+                                        If UnknownType Then
                                             FehlerText = "Fehler, unbekanntes Objekt, " + DvText
                                             WriteLine(1, FehlerText)
                                             FehlerInfo = FehlerInfo & FehlerText & vbLf
                                             Fehler = Fehler + 1
-                                            emlContentTypeVar = False
+                                            UnknownType = False
                                         Else
                                             WriteLine(1, "Export " + DvMessageItem.Type.ToString, Mid(DvFields.Item("FileName").Value, Len(DvRoot) + 10), Mid(emlPathFileName, Len(KerioMail) + 7), DvFields.Item("StatusTime").Value, DvFields.Item("Subject").Value)
                                         End If
 
                                     Else
-                                        ' CounterFlag keeps the file date step at the end of the
+                                        ' Skipped keeps the file date step at the end of the
                                         ' loop from running for a skipped item.
-                                        CounterFlag = True
+                                        Skipped = True
                                         FilterT += 1
                                         Try
                                             FileClose(2)
                                         Catch ex As Exception
                                         End Try
                                         If InStr(DvFields.Item("FileName").Value, "\errlog") <> 0 Then
-                                            FilterText = "Filter: David Errorlog Eintrag übersprungen, " + DvUserDummy + "," + DvFields.Item("Subject").Value
+                                            FilterText = "Filter: David Errorlog Eintrag übersprungen, " + DvArchiveID + "," + DvFields.Item("Subject").Value
                                             WriteLine(1, FilterText)
                                             FilterInfo = FilterInfo & FilterText & vbLf
                                             ' Each skip lowers emlMID by one. The number for this
@@ -833,12 +828,12 @@ Partial Public Class dv2kerio
                                             ' matches only the items actually processed.
                                             emlMID = emlMID - 1
                                         ElseIf DvMessageItem.Type = 7 Or DvMessageItem.Type = 12 Then
-                                            FilterText = "Filter: David Wiedervorlage Eintrag übersprungen, " + DvUserDummy + "," + DvFields.Item("Subject").Value
+                                            FilterText = "Filter: David Wiedervorlage Eintrag übersprungen, " + DvArchiveID + "," + DvFields.Item("Subject").Value
                                             WriteLine(1, FilterText)
                                             FilterInfo = FilterInfo & FilterText & vbLf
                                             emlMID = emlMID - 1
                                         Else
-                                            FilterText = "Filter: David Verknüpfung übersprungen, " + DvUserDummy + "," + DvFields.Item("Subject").Value
+                                            FilterText = "Filter: David Verknüpfung übersprungen, " + DvArchiveID + "," + DvFields.Item("Subject").Value
                                             WriteLine(1, FilterText)
                                             FilterInfo = FilterInfo & FilterText & vbLf
                                             emlMID = emlMID - 1
@@ -859,7 +854,7 @@ Partial Public Class dv2kerio
                                         FileClose(2)
                                         emlMID = emlMID - 1
 
-                                        FehlerText = "Fehler: Keine Typenzuweisung möglich," & Fehlermeldung(ex.Message.ToString) & "," & DvUserDummy & ",#" & Counter
+                                        FehlerText = "Fehler: Keine Typenzuweisung möglich," & Fehlermeldung(ex.Message.ToString) & "," & DvArchiveID & ",#" & Counter
                                         WriteLine(1, FehlerText)
                                         FehlerInfo = FehlerInfo & FehlerText & vbLf
                                         Fehler = Fehler + 1
@@ -882,7 +877,7 @@ Partial Public Class dv2kerio
                                     FileClose(2)
                                     emlMID = emlMID - 1
 
-                                    FehlerText = "Fehler: Keine Typenzuweisung möglich," & Fehlermeldung(ex2.Message.ToString) & "," & DvUserDummy & ",#" & Counter
+                                    FehlerText = "Fehler: Keine Typenzuweisung möglich," & Fehlermeldung(ex2.Message.ToString) & "," & DvArchiveID & ",#" & Counter
                                     WriteLine(1, FehlerText)
                                     FehlerInfo = FehlerInfo & FehlerText & vbLf
                                     Fehler = Fehler + 1
@@ -906,8 +901,8 @@ Partial Public Class dv2kerio
 
                                         ' The log path is shortened to start at the user's archive
                                         ' id.
-                                        If InStr(LCase(DvText), LCase(DvUserDummy)) <> 0 Then
-                                            DvText = Mid(LCase(DvText), InStr(LCase(DvText), LCase(DvUserDummy)))
+                                        If InStr(LCase(DvText), LCase(DvArchiveID)) <> 0 Then
+                                            DvText = Mid(LCase(DvText), InStr(LCase(DvText), LCase(DvArchiveID)))
                                         End If
                                         FilterText = "Filter: Datei ohne Inhalt, " + DvText
                                         WriteLine(1, FilterText)
@@ -929,7 +924,7 @@ Partial Public Class dv2kerio
 
                                         AddressItem = AddressBook.Item(Counter).AddressItem
                                         ' DvText identifies the contact in the error lines below.
-                                        DvText = DvUserDummy + "," + Mid(emlPathFileName, Len(KerioMail) + 7) + "," + AddressItem.LastName + "," + AddressItem.FirstName + "," + AddressItem.MiddleInitial
+                                        DvText = DvArchiveID + "," + Mid(emlPathFileName, Len(KerioMail) + 7) + "," + AddressItem.LastName + "," + AddressItem.FirstName + "," + AddressItem.MiddleInitial
                                         emlDate = AddressItem.StatusTime
 
                                         Try
@@ -1187,7 +1182,7 @@ Partial Public Class dv2kerio
 
                                             ' The export is logged before the file is closed, so a
                                             ' close error appears after the export line.
-                                            WriteLine(1, "Export DvAddressItem", DvUserDummy, Mid(emlPathFileName, Len(KerioMail) + 7), AddressItem.LastName, AddressItem.FirstName, AddressItem.MiddleInitial)
+                                            WriteLine(1, "Export DvAddressItem", DvArchiveID, Mid(emlPathFileName, Len(KerioMail) + 7), AddressItem.LastName, AddressItem.FirstName, AddressItem.MiddleInitial)
                                             Try
                                                 FileClose(2)
                                             Catch ex As Exception
@@ -1214,7 +1209,7 @@ Partial Public Class dv2kerio
                                         End Try
                                     End If
                                 Catch ex As Exception
-                                    FehlerText = "Fehler, keine Zuweisung möglich, " & Fehlermeldung(ex.ToString) & "," & DvUserDummy & "," & Counter & "," & Mid(emlPathFileName, Len(KerioMail) + 7)
+                                    FehlerText = "Fehler, keine Zuweisung möglich, " & Fehlermeldung(ex.ToString) & "," & DvArchiveID & "," & Counter & "," & Mid(emlPathFileName, Len(KerioMail) + 7)
                                     WriteLine(1, FehlerText)
                                     FehlerInfo = FehlerInfo & FehlerText & vbLf
                                     Fehler = Fehler + 1
@@ -1224,10 +1219,10 @@ Partial Public Class dv2kerio
 
                             ' The file's date is set to emlDate, the item's StatusTime. Skipped
                             ' items and files that were never written are left alone.
-                            If Not CounterFlag Then
+                            If Not Skipped Then
                                 If File.Exists(emlPathFileName) Then ChangeFileDateTime(emlPathFileName, emlDate)
                             Else
-                                CounterFlag = False
+                                Skipped = False
                             End If
 
                         Next
@@ -1242,18 +1237,18 @@ Partial Public Class dv2kerio
                         ' A full rewrite happens only when CheckBox232 is checked or the file is
                         ' missing. In every other case, the existing file is patched in place
                         ' below.
-                        If CheckBox232.Checked Or Not File.Exists(KerioMail & "\mail\" & DvLineDummy & "\status.fld") Then
+                        If CheckBox232.Checked Or Not File.Exists(KerioMail & "\mail\" & KerioFolder & "\status.fld") Then
 
-                            FileOpen(2, KerioMail & "\mail\" & DvLineDummy & "\status.fld", OpenMode.Output)
+                            FileOpen(2, KerioMail & "\mail\" & KerioFolder & "\status.fld", OpenMode.Output)
 
-                            ' DvStatus 4, 6 and 10 come from DisplayType or from the path suffix
+                            ' DvDisplayType 4, 6 and 10 come from DisplayType or from the path suffix
                             ' check above. Each selects a matching pair of T line and WIPF class,
                             ' and everything else is written as T0 / WIPF.Note.
-                            If DvStatus = 4 Then
+                            If DvDisplayType = 4 Then
                                 PrintLine(2, "T1")
-                            ElseIf DvStatus = 6 Then
+                            ElseIf DvDisplayType = 6 Then
                                 PrintLine(2, "T2")
-                            ElseIf DvStatus = 10 Then
+                            ElseIf DvDisplayType = 10 Then
                                 PrintLine(2, "T3")
                             Else
                                 PrintLine(2, "T0")
@@ -1262,8 +1257,8 @@ Partial Public Class dv2kerio
                             PrintLine(2, (Guid.NewGuid.ToString))
                             ' This is the same V encoding as for new parent folders: UTC creation
                             ' seconds since 1970 in 8 hex digits.
-                            DvTel = CInt((Directory.GetCreationTime(KerioMail & "\" & "mail" & "\" & DvLineDummy).ToUniversalTime - New DateTime(1970, 1, 1, 0, 0, 0)).TotalSeconds())
-                            PrintLine(2, "V" & Strings.Right("00000000" & Convert.ToString(DvTel, 16), 8))
+                            FolderTime = CInt((Directory.GetCreationTime(KerioMail & "\" & "mail" & "\" & KerioFolder).ToUniversalTime - New DateTime(1970, 1, 1, 0, 0, 0)).TotalSeconds())
+                            PrintLine(2, "V" & Strings.Right("00000000" & Convert.ToString(FolderTime, 16), 8))
                             ' U becomes the next free number after the last index used, and M
                             ' becomes the old count plus this archive's indices minus each skip
                             ' counted down in emlMID. For an empty archive, CounterVar is -1, so
@@ -1271,11 +1266,11 @@ Partial Public Class dv2kerio
                             PrintLine(2, "U" & Strings.Right("00000000" & Convert.ToString(emlUID + CounterVar + 1, 16), 8))
                             PrintLine(2, "M" & Trim(CInt(emlMID + CounterVar + 1)))
 
-                            If DvStatus = 4 Then
+                            If DvDisplayType = 4 Then
                                 PrintLine(2, "WIPF.Contact")
-                            ElseIf DvStatus = 6 Then
+                            ElseIf DvDisplayType = 6 Then
                                 PrintLine(2, "WIPF.Appointment")
-                            ElseIf DvStatus = 10 Then
+                            ElseIf DvDisplayType = 10 Then
                                 PrintLine(2, "WIPF.Task")
                             Else
                                 PrintLine(2, "WIPF.Note")
@@ -1287,10 +1282,10 @@ Partial Public Class dv2kerio
                             ' Rename fails if status.bak already exists, so an old backup is
                             ' removed first. The old file is then copied line by line, only U and
                             ' M are replaced, and all other lines are kept.
-                            If File.Exists(KerioMail & "\mail\" & DvLineDummy & "\status.bak") Then Kill(KerioMail & "\mail\" & DvLineDummy & "\status.bak")
-                            Rename(KerioMail & "\mail\" & DvLineDummy & "\status.fld", KerioMail & "\mail\" & DvLineDummy & "\status.bak")
-                            FileOpen(2, KerioMail & "\mail\" & DvLineDummy & "\status.bak", OpenMode.Input)
-                            FileOpen(3, KerioMail & "\mail\" & DvLineDummy & "\status.fld", OpenMode.Output)
+                            If File.Exists(KerioMail & "\mail\" & KerioFolder & "\status.bak") Then Kill(KerioMail & "\mail\" & KerioFolder & "\status.bak")
+                            Rename(KerioMail & "\mail\" & KerioFolder & "\status.fld", KerioMail & "\mail\" & KerioFolder & "\status.bak")
+                            FileOpen(2, KerioMail & "\mail\" & KerioFolder & "\status.bak", OpenMode.Input)
+                            FileOpen(3, KerioMail & "\mail\" & KerioFolder & "\status.fld", OpenMode.Output)
 
                             While Not EOF(2)
                                 DvText = LineInput(2)
@@ -1309,21 +1304,21 @@ Partial Public Class dv2kerio
                             ' After new messages have been added, an existing index.fld is moved
                             ' aside as index.bad. An older index.bad is deleted first so the
                             ' rename can succeed.
-                            If File.Exists(KerioMail & "\mail\" & DvLineDummy & "\index.fld") Then
-                                If File.Exists(KerioMail & "\mail\" & DvLineDummy & "\index.bad") Then Kill(KerioMail & "\mail\" & DvLineDummy & "\index.bad")
-                                Rename(KerioMail & "\mail\" & DvLineDummy & "\index.fld", KerioMail & "\mail\" & DvLineDummy & "\index.bad")
+                            If File.Exists(KerioMail & "\mail\" & KerioFolder & "\index.fld") Then
+                                If File.Exists(KerioMail & "\mail\" & KerioFolder & "\index.bad") Then Kill(KerioMail & "\mail\" & KerioFolder & "\index.bad")
+                                Rename(KerioMail & "\mail\" & KerioFolder & "\index.fld", KerioMail & "\mail\" & KerioFolder & "\index.bad")
                             End If
 
                         End If
                         Counter = 0
                     Catch ex As Exception
-                        WriteLine(1, "Fehler mit Status.fld", Fehlermeldung(ex.ToString), KerioMail & "\mail\" & DvLineDummy & "\status.fld")
+                        WriteLine(1, "Fehler mit Status.fld", Fehlermeldung(ex.ToString), KerioMail & "\mail\" & KerioFolder & "\status.fld")
                         Fehler = Fehler + 1
                     End Try
 
                 Else
                     'End of If Len
-                    FehlerText = "Fehler Verzeichnistiefe: Der Ordner '" & KerioMail & "\mail\" & DvLineDummy & "' konnte nicht angelegt werden."
+                    FehlerText = "Fehler Verzeichnistiefe: Der Ordner '" & KerioMail & "\mail\" & KerioFolder & "' konnte nicht angelegt werden."
                     WriteLine(1, FehlerText)
                     FehlerInfo = FehlerInfo & FehlerText & vbLf
                     Fehler = Fehler + 1
