@@ -6,25 +6,25 @@ Partial Public Class dv2kerio
 
     Private Sub CreateMigrationJob()
         Dim DvSession As DvApi32.IApplication = CreateObject("DVOBJAPILib.DvISEAPI")
-        Dim DvAuth As DvApi32.Account = DvSession.Logon(TextBox211.Text, dvUsername, dvPassword, "", "", dvAuthStr)
+        Dim DvAccount As DvApi32.Account = DvSession.Logon(TextBox211.Text, dvUsername, dvPassword, "", "", dvAuthStr)
         Dim row As DataRow
         Dim DvArchiveName As String
-        Dim DvArchiveName1 As String
+        Dim DvArchiveID As String
         Dim DvArchivePath As String
-        Dim DvArchiveRoot As String
+        Dim FolderName As String
         Dim DvUserArchiveRoot As String
         Dim i As Integer
         Dim l As Integer
-        Dim a As Integer
+        Dim ItemCount As Integer
         Dim p As Integer
         Dim KerioPath As String = ""
         Dim KerioMailbox As String
         Dim Path As String
-        Dim IMAPServer As String
+        Dim UserShowname As String
         Dim MailAddress As String
-        Dim Left As String
+        Dim ArchivePrefix As String
         Dim iPos As Integer
-        Dim IMAPUser As String
+        Dim KerioMailAdr As String
 
         ToolStripStatusLabel1.Text = "Erstelle Job"
         ToolStripStatusLabel2.Text = ""
@@ -53,83 +53,82 @@ Partial Public Class dv2kerio
             DvArchiveName = LCase(Trim(row(0)))
             ' Skips DvRoot and the 9 characters of "\archive\", leaving the ID relative to the
             ' archive folder, such as "user\abcdefgh\in".
-            DvArchiveName1 = LCase(Mid(DvArchiveName, Len(DvRoot) + 10))
+            DvArchiveID = LCase(Mid(DvArchiveName, Len(DvRoot) + 10))
             DvArchivePath = ""
-            If InStr(DvArchiveName1, "\") <> 0 Then
-                For i = 1 To Len(DvArchiveName1)
-                    If Mid(DvArchiveName1, i, 1) = "\" Then
+            If InStr(DvArchiveID, "\") <> 0 Then
+                For i = 1 To Len(DvArchiveID)
+                    If Mid(DvArchiveID, i, 1) = "\" Then
                         ' For each backslash, looks up the archive that ends at that point. If it
                         ' has no display name, the last segment of the ID prefix is used instead.
-                        DvArchiveRoot = RebuildName(DvAuth.ArchiveFromID(DvRoot & "\ARCHIVE\" & Mid(DvArchiveName1, 1, i - 1)).DisplayName)
-                        If Len(DvArchiveRoot) < 1 Then
-                            Left = Mid(DvArchiveName1, 1, i - 1)
-                            If InStr(Left, "\") <> 0 Then
-                                For l = Len(Left) To 1 Step -1
-                                    If Mid(Left, l, 1) = "\" Then
-                                        DvArchiveRoot = Mid(Left, l + 1)
+                        FolderName = RebuildName(DvAccount.ArchiveFromID(DvRoot & "\ARCHIVE\" & Mid(DvArchiveID, 1, i - 1)).DisplayName)
+                        If Len(FolderName) < 1 Then
+                            ArchivePrefix = Mid(DvArchiveID, 1, i - 1)
+                            If InStr(ArchivePrefix, "\") <> 0 Then
+                                For l = Len(ArchivePrefix) To 1 Step -1
+                                    If Mid(ArchivePrefix, l, 1) = "\" Then
+                                        FolderName = Mid(ArchivePrefix, l + 1)
                                         Exit For
                                     End If
                                 Next
                             Else
-                                DvArchiveRoot = Left
+                                FolderName = ArchivePrefix
                             End If
                         End If
                         If DvArchivePath <> "" Then
                             DvArchivePath = DvArchivePath & "\"
                         End If
-                        DvArchivePath = DvArchivePath & DvArchiveRoot
+                        DvArchivePath = DvArchivePath & FolderName
                     End If
                 Next
                 ' The full ID gets the same treatment for the final path segment.
-                DvArchiveRoot = RebuildName(DvAuth.ArchiveFromID(DvRoot & "\ARCHIVE\" & DvArchiveName1).DisplayName)
-                If Len(DvArchiveRoot) < 1 Then
-                    For l = Len(DvArchiveName1) To 1 Step -1
-                        If Mid(DvArchiveName1, l, 1) = "\" Then
-                            DvArchiveRoot = Mid(DvArchiveName1, l + 1)
+                FolderName = RebuildName(DvAccount.ArchiveFromID(DvRoot & "\ARCHIVE\" & DvArchiveID).DisplayName)
+                If Len(FolderName) < 1 Then
+                    For l = Len(DvArchiveID) To 1 Step -1
+                        If Mid(DvArchiveID, l, 1) = "\" Then
+                            FolderName = Mid(DvArchiveID, l + 1)
                             Exit For
                         End If
                     Next
-                    DvArchivePath = DvArchivePath & "\" & DvArchiveRoot
+                    DvArchivePath = DvArchivePath & "\" & FolderName
                 Else
-                    DvArchivePath = DvArchivePath & "\" & DvArchiveRoot
+                    DvArchivePath = DvArchivePath & "\" & FolderName
                 End If
             Else
                 ' For a single-level ID, uses the display name, or the raw ID if the display name
                 ' is empty.
-                DvArchivePath = RebuildName(DvAuth.ArchiveFromID(DvRoot & "\ARCHIVE\" & DvArchiveName1).DisplayName)
+                DvArchivePath = RebuildName(DvAccount.ArchiveFromID(DvRoot & "\ARCHIVE\" & DvArchiveID).DisplayName)
                 If Len(DvArchivePath) < 1 Then
-                    DvArchivePath = DvArchiveName1
+                    DvArchivePath = DvArchiveID
                 End If
             End If
-            Path = DvArchiveName1
+            Path = DvArchiveID
             p = Len(Path)
-            a = 0
             ' Item count of this archive alone. It is added to the totals below only when the
             ' archive is queued.
-            a = DvAuth.ArchiveFromID(DvArchiveName).AllItems.Count
+            ItemCount = DvAccount.ArchiveFromID(DvArchiveName).AllItems.Count
             If Path.StartsWith("user\") Then
                 ' Keeps the first 13 characters of the relative name, which is "user\" plus an
                 ' 8-character user ID, and so yields the user's root archive. For example, with
                 ' the relative name "user\abcdefgh\in" (16 characters), the last 3 characters are
                 ' dropped.
-                DvUserArchiveRoot = Mid(DvArchiveName, 1, Len(DvArchiveName) - (Len(DvArchiveName1) - 13))
-                IMAPServer = RebuildName(DvAuth.ArchiveFromID(DvUserArchiveRoot).DisplayName)
+                DvUserArchiveRoot = Mid(DvArchiveName, 1, Len(DvArchiveName) - (Len(DvArchiveID) - 13))
+                UserShowname = RebuildName(DvAccount.ArchiveFromID(DvUserArchiveRoot).DisplayName)
                 ' With no program path and no loaded user config there is nothing to match
                 ' against, so every user archive goes to the public "Benutzer" folder.
                 If KerioPrg = "" And dtKerioUser.Rows.Count = 0 Then
-                    KerioPath = KerioMailbox & "\Benutzer\" & IMAPServer
+                    KerioPath = KerioMailbox & "\Benutzer\" & UserShowname
                 Else
                     Dim UserFound As Boolean = False
-                    For Each KerioUserRow In dtUser.Rows
+                    For Each DvUserRow In dtUser.Rows
                         ' Compares the first column against the 8-character user ID taken from the
                         ' archive path.
-                        If LCase(KerioUserRow(0)) = LCase(Mid(Path, 6, 8)) Then
+                        If LCase(DvUserRow(0)) = LCase(Mid(Path, 6, 8)) Then
                             ' A user without addresses matches none, not those of the user before.
                             dtMailTemp.Clear()
-                            If KerioUserRow(3).ToString <> "" Then
+                            If DvUserRow(3).ToString <> "" Then
                                 dtMailTemp.Reset()
                                 dtMailTemp.Columns.Add("Name", Type.GetType("System.String"))
-                                MailAddress = KerioUserRow(3)
+                                MailAddress = DvUserRow(3)
                                 ' Splits the semicolon-separated address list into one row per
                                 ' address. The piece after the last semicolon is added after the
                                 ' loop, so a list with no semicolons gives a single row.
@@ -141,15 +140,15 @@ Partial Public Class dv2kerio
                             End If
                             ' UserFound does not stop these loops, so when several addresses
                             ' match, the last match sets KerioPath.
-                            For Each KerioMailTempRow In dtMailTemp.Rows
-                                If KerioMailTempRow(0).ToString <> "" Then
+                            For Each MailTempRow In dtMailTemp.Rows
+                                If MailTempRow(0).ToString <> "" Then
                                     For Each KerioUserCfgRow In dtKerioUser.Rows
                                         If KerioUserCfgRow(3).GetType.ToString <> "System.DBNull" Then
-                                            IMAPUser = KerioUserCfgRow(3)
+                                            KerioMailAdr = KerioUserCfgRow(3)
                                         Else
-                                            IMAPUser = ""
+                                            KerioMailAdr = ""
                                         End If
-                                        If KerioMailTempRow(0) = KerioUserCfgRow(0) + "@" + KerioUserCfgRow(1) Then
+                                        If MailTempRow(0) = KerioUserCfgRow(0) + "@" + KerioUserCfgRow(1) Then
                                             KerioPath = KerioUserCfgRow(1) + "\" + KerioUserCfgRow(0)
                                             UserFound = True
                                             Exit For
@@ -157,29 +156,29 @@ Partial Public Class dv2kerio
                                         ' Aliases from column 3 are checked only while CheckBox233
                                         ' is unchecked. A single alias and a semicolon-separated
                                         ' list are handled separately.
-                                        If Not CheckBox233.Checked And IMAPUser <> "" And InStr(IMAPUser, ";") < 1 Then
-                                            If KerioMailTempRow(0) = IMAPUser + "@" + KerioUserCfgRow(1) Then
+                                        If Not CheckBox233.Checked And KerioMailAdr <> "" And InStr(KerioMailAdr, ";") < 1 Then
+                                            If MailTempRow(0) = KerioMailAdr + "@" + KerioUserCfgRow(1) Then
                                                 KerioPath = KerioUserCfgRow(1) + "\" + KerioUserCfgRow(0)
                                                 UserFound = True
                                                 Exit For
                                             End If
-                                        ElseIf Not CheckBox233.Checked And IMAPUser <> "" And InStr(IMAPUser, ";") Then
-                                            Do While InStr(IMAPUser, ";") <> 0
-                                                If KerioMailTempRow(0) = Mid(IMAPUser, 1, InStr(IMAPUser, ";") - 1) + "@" + KerioUserCfgRow(1) Then
+                                        ElseIf Not CheckBox233.Checked And KerioMailAdr <> "" And InStr(KerioMailAdr, ";") Then
+                                            Do While InStr(KerioMailAdr, ";") <> 0
+                                                If MailTempRow(0) = Mid(KerioMailAdr, 1, InStr(KerioMailAdr, ";") - 1) + "@" + KerioUserCfgRow(1) Then
                                                     KerioPath = KerioUserCfgRow(1) + "\" + KerioUserCfgRow(0)
                                                     UserFound = True
                                                     ' Leaves the loop over config rows, not just the Do
                                                     ' loop.
                                                     Exit For
                                                 End If
-                                                IMAPUser = Mid(IMAPUser, InStr(IMAPUser, ";") + 1)
+                                                KerioMailAdr = Mid(KerioMailAdr, InStr(KerioMailAdr, ";") + 1)
                                             Loop
-                                            If KerioMailTempRow(0) = IMAPUser + "@" + KerioUserCfgRow(1) Then
+                                            If MailTempRow(0) = KerioMailAdr + "@" + KerioUserCfgRow(1) Then
                                                 KerioPath = KerioUserCfgRow(1) + "\" + KerioUserCfgRow(0)
                                                 UserFound = True
                                                 Exit For
                                             End If
-                                            IMAPUser = ""
+                                            KerioMailAdr = ""
                                         End If
                                     Next
                                 End If
@@ -189,7 +188,7 @@ Partial Public Class dv2kerio
                     ' Users with no address match fall back to a public folder named after the
                     ' user archive's display name.
                     If UserFound = False Then
-                        KerioPath = KerioMailbox & "\Benutzer\" & IMAPServer
+                        KerioPath = KerioMailbox & "\Benutzer\" & UserShowname
                     End If
                 End If
                 ' Removes "user\" and the 8-character ID. What remains is either empty or starts
@@ -243,12 +242,12 @@ Partial Public Class dv2kerio
                             End If
                             ' Cuts the full archive ID back to the end of that first segment so
                             ' that segment's display name can be looked up.
-                            KerioPath = KerioPath & "\" & RebuildName(DvAuth.ArchiveFromID(Mid(DvArchiveName, 1, Len(DvArchiveName) - Len(Path) + p)).DisplayName)
+                            KerioPath = KerioPath & "\" & RebuildName(DvAccount.ArchiveFromID(Mid(DvArchiveName, 1, Len(DvArchiveName) - Len(Path) + p)).DisplayName)
                     End Select
                     ' Appends the deeper levels only when the archive lies below the mapped
                     ' top-level folder.
                     If Len(Path) > p And Mid(Path, p + 1, 1) = "\" Then
-                        KerioPath = KerioPath & "\" & UserPfad(DvArchivePath, TrimShowname(DvAuth.ArchiveFromID(DvUserArchiveRoot).FullPath))
+                        KerioPath = KerioPath & "\" & UserPfad(DvArchivePath, TrimShowname(DvAccount.ArchiveFromID(DvUserArchiveRoot).FullPath))
                         ' Folds this subfolder into Drafts itself and keeps whatever follows it.
                         ' The match ignores case because of ToLower.
                         If InStr(KerioPath.ToLower, "\drafts\entw&apw-rfe\") <> 0 Then
@@ -262,18 +261,18 @@ Partial Public Class dv2kerio
             Else
                 KerioPath = KerioMailbox & "\" & DvArchivePath
             End If
-            ToolStripStatusLabel2.Text = DvArchiveName1
+            ToolStripStatusLabel2.Text = DvArchiveID
             ' User archives are always queued. Other archives are queued only when their grid row
             ' has the third column ticked.
             If DvArchiveName.StartsWith(DvRoot & "\archive\user") Then
-                dtMigrate.Rows.Add(DvArchiveName1, KerioPath, a)
+                dtMigrate.Rows.Add(DvArchiveID, KerioPath, ItemCount)
                 ' GesamtObj is not reset here, so it keeps adding to any earlier value.
-                GesamtObj = GesamtObj + a
+                GesamtObj = GesamtObj + ItemCount
             Else
                 For i = 0 To DataGridView401.RowCount - 1
                     If Mid(DvArchiveName, Len(DvRoot) + 10) = DataGridView401.Rows(i).Cells(0).Value And DataGridView401.Rows(i).Cells(2).Value = True Then
-                        dtMigrate.Rows.Add(DvArchiveName1, KerioPath, a)
-                        GesamtObj = GesamtObj + a
+                        dtMigrate.Rows.Add(DvArchiveID, KerioPath, ItemCount)
+                        GesamtObj = GesamtObj + ItemCount
                         Exit For
                     End If
                 Next
