@@ -5,10 +5,10 @@ Partial Public Class dv2kerio
     Inherits System.Windows.Forms.Form
 
     Private Sub ReadDvVerteil(Datensatz As String)
-        Dim Content, Daten, Art, Empfaenger As String
+        Dim Content, Bezeichnung, Zielordner, Empfaenger As String
         Content = ""
-        Daten = ""
-        Art = ""
+        Bezeichnung = ""
+        Zielordner = ""
         Empfaenger = ""
         ' Trailing NULs are stripped first so that the last field carries no NUL and the loop
         ' below ends on an empty string.
@@ -33,23 +33,23 @@ Partial Public Class dv2kerio
                 Case Chr(&H2)
                     ' The characters are turned back into their Default-encoding bytes and read
                     ' again as code page 850.
-                    Daten = System.Text.Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Mid(Content, 2)))
+                    Bezeichnung = System.Text.Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Mid(Content, 2)))
                 Case Chr(&H3)
-                    Art = LCase(Mid(Content, 2))
+                    Zielordner = LCase(Mid(Content, 2))
             End Select
         Loop
-        ' Art is lowercased, so this prefix test only matches when DvRoot is lowercase too. Rows
+        ' Zielordner is lowercased, so this prefix test only matches when DvRoot is lowercase too. Rows
         ' without an "@" in the recipient are dropped.
-        If InStr(Empfaenger, "@") And DvRoot = Mid(Art, 1, Len(DvRoot)) Then
-            dtAlias.Rows.Add(Daten, Empfaenger, Art)
+        If InStr(Empfaenger, "@") And DvRoot = Mid(Zielordner, 1, Len(DvRoot)) Then
+            dtAlias.Rows.Add(Bezeichnung, Empfaenger, Zielordner)
         End If
     End Sub
 
     Private Sub ReadDvVerteilArc(Datensatz As String)
-        Dim Content, Daten, Art, Empfaenger As String
+        Dim Content, Bezeichnung, Zielordner, Empfaenger As String
         Content = ""
-        Daten = ""
-        Art = ""
+        Bezeichnung = ""
+        Zielordner = ""
         Empfaenger = ""
         Do While Strings.Right(Datensatz, 1) = Chr(0)
             Datensatz = Mid(Datensatz, 1, Len(Datensatz) - 1)
@@ -57,9 +57,9 @@ Partial Public Class dv2kerio
 
         ' Fixed header: characters 3 to 137 hold a name that must end in a NUL within those 135
         ' characters. Tagged fields start at character 139.
-        Daten = Mid(Datensatz, 3, 135)
-        Daten = Mid(Daten, 1, InStr(Daten, Chr(0)) - 1)
-        Daten = System.Text.Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Daten))
+        Bezeichnung = Mid(Datensatz, 3, 135)
+        Bezeichnung = Mid(Bezeichnung, 1, InStr(Bezeichnung, Chr(0)) - 1)
+        Bezeichnung = System.Text.Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Bezeichnung))
         Datensatz = Mid(Datensatz, 139)
         Do While Datensatz <> ""
             If InStr(Mid(Datensatz, 2), Chr(0)) Then
@@ -69,16 +69,16 @@ Partial Public Class dv2kerio
                 Content = Mid(Datensatz, 2)
                 Datensatz = ""
             End If
-            ' The tags here differ from ReadDvVerteil: 2 is the recipient and 1 is Art.
+            ' The tags here differ from ReadDvVerteil: 2 is the recipient and 1 is Zielordner.
             Select Case Mid(Content, 1, 1)
                 Case Chr(&H2)
                     Empfaenger = Mid(Content, 2)
                 Case Chr(&H1)
-                    Art = LCase(Mid(Content, 2))
+                    Zielordner = LCase(Mid(Content, 2))
             End Select
         Loop
-        If InStr(Empfaenger, "@") And DvRoot = Mid(Art, 1, Len(DvRoot)) Then
-            dtAlias.Rows.Add(Daten, Empfaenger, Art)
+        If InStr(Empfaenger, "@") And DvRoot = Mid(Zielordner, 1, Len(DvRoot)) Then
+            dtAlias.Rows.Add(Bezeichnung, Empfaenger, Zielordner)
         End If
     End Sub
 
@@ -123,15 +123,15 @@ Partial Public Class dv2kerio
         Dim Content, Datensatz As String
         Dim DvFile, KFile, SPart, Feld As String
         Dim i As Integer
-        Dim Art, Benutzer, AbsenderAlias, Empfaenger, Absender, TAbsender, KAbsender, Zielordner, DvZielordner As String
+        Dim Art, Bezeichnung, AbsenderAlias, Empfaenger, Absender, Betreff, KAbsender, AbsenderAdresse, DvZielordner As String
         Art = ""
-        Benutzer = ""
+        Bezeichnung = ""
         AbsenderAlias = ""
         Empfaenger = ""
         Absender = ""
-        TAbsender = ""
+        Betreff = ""
         KAbsender = ""
-        Zielordner = ""
+        AbsenderAdresse = ""
         DvZielordner = ""
 
         DvFile = DvRoot & "\archive\user\" & TBenutzer & "\in\archive.urt"
@@ -153,8 +153,8 @@ Partial Public Class dv2kerio
                         AbsenderAlias = ""
                         Empfaenger = ""
                         Absender = ""
-                        Zielordner = ""
-                        TAbsender = ""
+                        AbsenderAdresse = ""
+                        Betreff = ""
                         Datensatz = Mid(Mid(Content, i * 725 + 1, i * 725 + 725), 1, 275)
                         Do While Strings.Right(Datensatz, 1) = vbNullChar
                             Datensatz = Mid(Datensatz, 1, Len(Datensatz) - 1)
@@ -162,9 +162,9 @@ Partial Public Class dv2kerio
 
                         ' Art is the decimal code of the second character, e.g. Chr(8) gives "8".
                         Art = Trim(Str(Asc(Mid(Datensatz, 2, 1))))
-                        Benutzer = Mid(Datensatz, 3, 135)
-                        Benutzer = Mid(Benutzer, 1, InStr(Benutzer, Chr(0)) - 1)
-                        Benutzer = System.Text.Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Benutzer))
+                        Bezeichnung = Mid(Datensatz, 3, 135)
+                        Bezeichnung = Mid(Bezeichnung, 1, InStr(Bezeichnung, Chr(0)) - 1)
+                        Bezeichnung = System.Text.Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Bezeichnung))
                         Datensatz = Mid(Datensatz, 139)
                         Do While Datensatz <> ""
                             If InStr(Mid(Datensatz, 2), Chr(0)) Then
@@ -188,20 +188,20 @@ Partial Public Class dv2kerio
                         ' A tag-2 value containing "@" is a sender address; any other value is subject
                         ' text.
                         If InStr(KAbsender, "@") Then
-                            Zielordner = KAbsender
+                            AbsenderAdresse = KAbsender
                         ElseIf KAbsender <> "" Then
-                            TAbsender = KAbsender
+                            Betreff = KAbsender
                         End If
-                        If Zielordner = "" And InStr(Empfaenger, "@") Then
-                            Zielordner = Empfaenger
-                        ElseIf TAbsender = "" And Empfaenger <> "" And Not Art = "8" Then
-                            TAbsender = Empfaenger
+                        If AbsenderAdresse = "" And InStr(Empfaenger, "@") Then
+                            AbsenderAdresse = Empfaenger
+                        ElseIf Betreff = "" And Empfaenger <> "" And Not Art = "8" Then
+                            Betreff = Empfaenger
                         End If
-                        If Not Zielordner = "" And InStr(Absender, "@") Then
+                        If Not AbsenderAdresse = "" And InStr(Absender, "@") Then
                             AbsenderAlias = Empfaenger
-                            Zielordner = Absender
-                        ElseIf TAbsender = "" And Absender <> "" And Not Art = "8" Then
-                            TAbsender = Absender
+                            AbsenderAdresse = Absender
+                        ElseIf Betreff = "" And Absender <> "" And Not Art = "8" Then
+                            Betreff = Absender
                         End If
                         ' The user's own trash folder becomes the Junk E-mail folder.
                         If (LCase(DvZielordner)).EndsWith("archive\user\" & TBenutzer & "\system\trash") Then
@@ -223,35 +223,35 @@ Partial Public Class dv2kerio
                             End If
                         End If
                         ' A rule is written only with a target folder and at least one condition.
-                        If Not DvZielordner = "" AndAlso (Not TAbsender = "" Or Not Zielordner = "") Then
-                            dtVerteil.Rows.Add(Art, TBenutzer, Benutzer, TAbsender, AbsenderAlias, Zielordner, DvZielordner)
+                        If Not DvZielordner = "" AndAlso (Not Betreff = "" Or Not AbsenderAdresse = "") Then
+                            dtVerteil.Rows.Add(Art, TBenutzer, Bezeichnung, Betreff, AbsenderAlias, AbsenderAdresse, DvZielordner)
 
                             ' Quotes and backslashes in the values are escaped for the sieve strings.
-                            TAbsender = Replace(Replace(TAbsender, "\", "\\"), """", "\""")
-                            Zielordner = Replace(Replace(Zielordner, "\", "\\"), """", "\""")
+                            Betreff = Replace(Replace(Betreff, "\", "\\"), """", "\""")
+                            AbsenderAdresse = Replace(Replace(AbsenderAdresse, "\", "\\"), """", "\""")
                             ' File number 1 is also used by ReadKerioCfg, so the two must not run
                             ' interleaved.
                             FileOpen(1, KFile, OpenMode.Append)
                             ' One rule per record: sender only, subject only, or both combined with
                             ' allof. Each rule is named by its "#!1" line and ends with stop.
-                            If Not Zielordner = "" And TAbsender = "" Then
-                                PrintLine(1, "#!1 " & Benutzer)
-                                PrintLine(1, "if address :all :contains ""From"" """ & Zielordner & """ {")
+                            If Not AbsenderAdresse = "" And Betreff = "" Then
+                                PrintLine(1, "#!1 " & Bezeichnung)
+                                PrintLine(1, "if address :all :contains ""From"" """ & AbsenderAdresse & """ {")
                                 PrintLine(1, "  fileinto """ & DvZielordner & """;")
                                 PrintLine(1, "  stop;")
                                 PrintLine(1, "}")
                                 PrintLine(1, "")
-                            ElseIf Zielordner = "" And Not TAbsender = "" Then
-                                PrintLine(1, "#!1 " & Benutzer)
-                                PrintLine(1, "If header :contains ""Subject"" """ & TAbsender & """ {")
+                            ElseIf AbsenderAdresse = "" And Not Betreff = "" Then
+                                PrintLine(1, "#!1 " & Bezeichnung)
+                                PrintLine(1, "If header :contains ""Subject"" """ & Betreff & """ {")
                                 PrintLine(1, "  fileinto """ & DvZielordner & """;")
                                 PrintLine(1, "  stop;")
                                 PrintLine(1, "}")
                                 PrintLine(1, "")
-                            ElseIf Not Zielordner = "" And Not TAbsender = "" Then
-                                PrintLine(1, "#!1 " & Benutzer)
-                                PrintLine(1, "if allof (address :all :contains ""From"" """ & Zielordner & _
-                                          """, header :contains ""Subject"" """ & TAbsender & """) {")
+                            ElseIf Not AbsenderAdresse = "" And Not Betreff = "" Then
+                                PrintLine(1, "#!1 " & Bezeichnung)
+                                PrintLine(1, "if allof (address :all :contains ""From"" """ & AbsenderAdresse & _
+                                          """, header :contains ""Subject"" """ & Betreff & """) {")
                                 PrintLine(1, "  fileinto """ & DvZielordner & """;")
                                 PrintLine(1, "  stop;")
                                 PrintLine(1, "}")
@@ -385,11 +385,11 @@ Partial Public Class dv2kerio
 
     Private Function ReadKerioCfg(Section As String, Key As String) As String
 
-        Dim Datei, Daten, Content, SImMail As String
+        Dim Datei, Abschnitt, Content, VarKey As String
         Datei = ""
-        Daten = ""
+        Abschnitt = ""
         Content = ""
-        SImMail = "<variable name=""" & Key & """>"
+        VarKey = "<variable name=""" & Key & """>"
 
         ' The configuration under KerioPrg is preferred. CfgInStore marks use of the local copy
         ' under \cfg.
@@ -410,9 +410,9 @@ Partial Public Class dv2kerio
                     ' Lines are trimmed and the section header must match exactly. After it, the
                     ' first line holding the key is taken, even if it lies in a later section.
                     If Content = "<table name=""" & Section & """>" Or Content = "<list name=""" & Section & """>" Then
-                        Daten = Section
-                    ElseIf Daten = Section AndAlso InStr(Content, SImMail) Then
-                        Content = Mid(Content, InStr(Content, SImMail) + Len(SImMail))
+                        Abschnitt = Section
+                    ElseIf Abschnitt = Section AndAlso InStr(Content, VarKey) Then
+                        Content = Mid(Content, InStr(Content, VarKey) + Len(VarKey))
                         Content = Mid(Content, 1, InStr(Content, "</variable>") - 1)
                         Exit Do
                     End If
