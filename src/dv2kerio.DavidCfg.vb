@@ -4,44 +4,27 @@ Imports System.IO
 Partial Public Class dv2kerio
     Inherits System.Windows.Forms.Form
 
-    'globale Variablen
-
-    'private Variablen
-
     Private Sub ReadDvCfg()
 
         Dim objDvApp As DvApi32.IApplication = CreateObject("DVOBJAPILib.DvISEAPI")
-        Dim objAuth As DvApi32.Account = objDvApp.Logon(TextBox211.Text, dvUsername, dvPassword, "", "", dvAuthStr)
+        Dim objAccount As DvApi32.Account = objDvApp.Logon(TextBox211.Text, dvUsername, dvPassword, "", "", dvAuthStr)
         Dim objDvArch As DvApi32.Archive
         Dim objDvArchItm As DvApi32.MessageItems
         Dim objMsgItm As DvApi32.IMessageItem2
 
-        Dim dvUsr As String
-        Dim dvUsrID As String
-        Dim dvKom As String
-        Dim dvVal As String
+        Dim Feld As String
+        Dim Datensatz As String
         Dim ArchiveEncoding As Encoding = Encoding.Default
         Dim sBuf As String
-        Dim nBuf As String
         Dim sTmp As String
-        Dim sDat As String
-        Dim lByte As String
-        Dim lHexByte0 As String
-        Dim lHexByte1 As String
-        Dim lHexByte2 As String
-        Dim lHexByte3 As String
-        Dim lSize As Integer
         Dim toaddress As String
-        Dim fromaddress As String
         Dim fromdomain As String
         Dim DomainList As String
-        Dim convword As String
-        Dim convword2 As String
-        Dim ConvInt As Integer
-        Dim ConvInt2 As Integer
+        Dim Content As String
+        Dim Geloescht As String
+        Dim PortNr As Integer
         Dim UserAdr As String
         Dim NewAdr As String
-        Dim ID As String
         Dim UserID As String
         Dim Username As String
         Dim Loginname As String
@@ -56,9 +39,7 @@ Partial Public Class dv2kerio
         Dim BZusatz2 As String
         Dim BZusatz3 As String
         Dim BZusatz4 As String
-        Dim sGrabDat As String
         Dim sGrabName As String
-        Dim sGrabID As String
 
         Dim Server As String
         Dim Port As String
@@ -70,9 +51,7 @@ Partial Public Class dv2kerio
         Dim SMTPPrt As String
         Dim SMTPusr As String
 
-        Dim SendIP As String
         Dim Status As String
-        Dim Archiv As String
         Dim UserFound As Boolean = False
 
         sGrabName = ""
@@ -150,40 +129,40 @@ Partial Public Class dv2kerio
                 ' Encoding.Default is the system ANSI code page. With a single-byte code page
                 ' each byte becomes one character, so the Mid positions below equal byte
                 ' offset plus one. The same holds for every file read in this method.
-                convword = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
+                Content = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
 
                 ' david.usr is read as 2048-character records. CInt rounds, so a trailing
                 ' partial record counts only when it is more than half a record long. For
                 ' example, 5000 characters gives 2.44, which is 2 records, while 5200 gives
                 ' 2.54, which is 3.
-                For m = 0 To CInt(Len(convword) / 2048) - 1
+                For m = 0 To CInt(Len(Content) / 2048) - 1
                     ' Only the first 800 characters of record m are used, which are characters
                     ' m*2048+1 to m*2048+800 of the file.
-                    dvVal = Mid(Mid(convword, m * 2048 + 1, m * 2048 + 2048), 1, 800)
+                    Datensatz = Mid(Mid(Content, m * 2048 + 1, m * 2048 + 2048), 1, 800)
 
-                    If Mid(dvVal, 1, 1) = Chr(0) Then
+                    If Mid(Datensatz, 1, 1) = Chr(0) Then
                         Status = "U"
                     Else
                         Status = "D"
                     End If
 
-                    UserID = Microsoft.VisualBasic.Right("00" & Hex(Microsoft.VisualBasic.Asc(Mid(dvVal, 10, 1))).ToString, 2) + Microsoft.VisualBasic.Right("00" & Hex(Microsoft.VisualBasic.Asc(Mid(dvVal, 9, 1))).ToString, 2) + Microsoft.VisualBasic.Right("00" & Hex(Microsoft.VisualBasic.Asc(Mid(dvVal, 8, 1))).ToString, 2) + Microsoft.VisualBasic.Right("00" & Hex(Microsoft.VisualBasic.Asc(Mid(dvVal, 7, 1))).ToString, 2)
+                    UserID = Microsoft.VisualBasic.Right("00" & Hex(Microsoft.VisualBasic.Asc(Mid(Datensatz, 10, 1))), 2) + Microsoft.VisualBasic.Right("00" & Hex(Microsoft.VisualBasic.Asc(Mid(Datensatz, 9, 1))), 2) + Microsoft.VisualBasic.Right("00" & Hex(Microsoft.VisualBasic.Asc(Mid(Datensatz, 8, 1))), 2) + Microsoft.VisualBasic.Right("00" & Hex(Microsoft.VisualBasic.Asc(Mid(Datensatz, 7, 1))), 2)
 
                     ' The field list starts at character 131. Trailing NULs are stripped so
-                    ' that an empty dvVal means every field has been read.
-                    dvVal = Mid(dvVal, 131)
+                    ' that an empty Datensatz means every field has been read.
+                    Datensatz = Mid(Datensatz, 131)
 
-                    While Microsoft.VisualBasic.Right(dvVal, 1) = Chr(0)
-                        dvVal = Mid(dvVal, 1, Len(dvVal) - 1)
+                    While Microsoft.VisualBasic.Right(Datensatz, 1) = Chr(0)
+                        Datensatz = Mid(Datensatz, 1, Len(Datensatz) - 1)
                     End While
 
                     ' A record whose field text contains "(User Template)" never enters the
                     ' loop and adds no row.
-                    While InStr(dvVal, "(User Template)") = 0
+                    While InStr(Datensatz, "(User Template)") = 0
                         ' Fields are exhausted. A row is added only when the user has an
                         ' archive folder. An empty name falls back to the login name, then to
                         ' the ID.
-                        If dvVal = "" Then
+                        If Datensatz = "" Then
                             If System.IO.Directory.Exists(DvRoot & "\archive\user\" & UserID) Then
                                 If UserName = "" And Loginname <> "" Then
                                     UserName = Loginname
@@ -215,27 +194,27 @@ Partial Public Class dv2kerio
                             BZusatz4 = Nothing
                             Exit While
                         Else
-                            ' A field runs from the second character up to the next NUL. dvVal
-                            ' then restarts at that NUL, which the Mid(dvVal, 2) on the next
+                            ' A field runs from the second character up to the next NUL. Datensatz
+                            ' then restarts at that NUL, which the Mid(Datensatz, 2) on the next
                             ' pass skips.
-                            If InStr(Mid(dvVal, 2), Chr(0)) <> 0 Then
-                                dvKom = Mid(dvVal, 2, InStr(Mid(dvVal, 2), Chr(0)) - 1)
-                                dvVal = Mid(dvVal, InStr(Mid(dvVal, 2), Chr(0)) + 1)
+                            If InStr(Mid(Datensatz, 2), Chr(0)) <> 0 Then
+                                Feld = Mid(Datensatz, 2, InStr(Mid(Datensatz, 2), Chr(0)) - 1)
+                                Datensatz = Mid(Datensatz, InStr(Mid(Datensatz, 2), Chr(0)) + 1)
                             Else
-                                dvKom = Mid(dvVal, 2)
-                                dvVal = ""
+                                Feld = Mid(Datensatz, 2)
+                                Datensatz = ""
                             End If
 
                             ' The first character of a field is its type code. Unknown codes
                             ' are ignored.
-                            Select Case Mid(dvKom, 1, 1)
+                            Select Case Mid(Feld, 1, 1)
                                 Case Chr(1)
                                     ' Getting the ANSI bytes back and decoding them as code
                                     ' page 850 turns the stored text into the right
                                     ' characters.
-                                    Loginname = Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Mid(dvKom, 2)))
+                                    Loginname = Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Mid(Feld, 2)))
                                 Case Chr(13)   'email adressen
-                                    UserAdr = Mid(dvKom, 2)
+                                    UserAdr = Mid(Feld, 2)
                                     ' Addresses are comma-separated. Entries without "@" are
                                     ' dropped, and the rest are joined with ";".
                                     While InStr(UserAdr, ",") <> 0
@@ -280,7 +259,7 @@ Partial Public Class dv2kerio
                                     End If
                                 Case Chr(21)
                                     'username
-                                    UserName = Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Mid(dvKom, 2)))
+                                    UserName = Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Mid(Feld, 2)))
                                     ' Only the part before the first tab is kept as the user
                                     ' name.
                                     If InStr(UserName, Chr(9)) > 0 Then
@@ -288,34 +267,34 @@ Partial Public Class dv2kerio
                                     End If
                                 Case Chr(9)
                                     'BName
-                                    BName = Mid(dvKom, 2)
+                                    BName = Mid(Feld, 2)
                                 Case Chr(3)
                                     'BKuerzel
-                                    BKuerzel = Mid(dvKom, 2)
+                                    BKuerzel = Mid(Feld, 2)
                                 Case Chr(10)
                                     'BTitel
-                                    BTitel = Mid(dvKom, 2)
+                                    BTitel = Mid(Feld, 2)
                                 Case Chr(11)
                                     'BFax
-                                    BFax = Mid(dvKom, 2)
+                                    BFax = Mid(Feld, 2)
                                 Case Chr(12)
                                     'BTel
-                                    BTel = Mid(dvKom, 2)
+                                    BTel = Mid(Feld, 2)
                                 Case Chr(14)
                                     'zusatztext 1
-                                    BZusatz1 = Mid(dvKom, 2)
+                                    BZusatz1 = Mid(Feld, 2)
                                 Case Chr(15)
                                     'zusatztext 2
-                                    BZusatz2 = Mid(dvKom, 2)
+                                    BZusatz2 = Mid(Feld, 2)
                                 Case Chr(16)
                                     'zusatztext 3
-                                    BZusatz3 = Mid(dvKom, 2)
+                                    BZusatz3 = Mid(Feld, 2)
                                 Case Chr(17)
                                     'zusatztext 4
-                                    BZusatz4 = Mid(dvKom, 2)
+                                    BZusatz4 = Mid(Feld, 2)
                                 Case Chr(18)
                                     'bsms
-                                    BSMS = Mid(dvKom, 2)
+                                    BSMS = Mid(Feld, 2)
                             End Select
                         End If
                     End While
@@ -344,7 +323,7 @@ Partial Public Class dv2kerio
             Next
             If UserFound = False Then
                 UserID = UserFolder(0)
-                sGrabName = TrimShowname(objAuth.ArchiveFromID(DvRoot & "\archive\user\" & UserID).DisplayName)
+                sGrabName = TrimShowname(objAccount.ArchiveFromID(DvRoot & "\archive\user\" & UserID).DisplayName)
                 If UserID = "00000000" Then
                     Status = "S"
                 Else
@@ -365,7 +344,7 @@ Partial Public Class dv2kerio
 
 
         'Grabbingserver untersuchen
-        objDvArch = objAuth.ArchiveFromID(DvRoot & "\archive\system\david\dvgrab")
+        objDvArch = objAccount.ArchiveFromID(DvRoot & "\archive\system\david\dvgrab")
         objDvArchItm = objDvArch.AllItems
 
         If objDvArch.AllItems.Count > 0 Then
@@ -431,17 +410,17 @@ Partial Public Class dv2kerio
             If System.IO.File.Exists(DvRoot & "\code\david.rdf") Then
                 FileCopy(DvRoot & "\code\david.rdf", ".\tmp\david.tmp")
 
-                convword = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
+                Content = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
 
                 ' david.rdf uses 900-character records. Only the first 275 characters are
                 ' looked at, records starting with Chr(1) are skipped, and the rest is passed
                 ' on from character 26.
-                For m = 0 To CInt(Len(convword) / 900) - 1
-                    dvVal = Mid(Mid(convword, m * 900 + 1, m * 900 + 900), 1, 275)
-                    Select Case Mid(dvVal, 1, 1)
+                For m = 0 To CInt(Len(Content) / 900) - 1
+                    Datensatz = Mid(Mid(Content, m * 900 + 1, m * 900 + 900), 1, 275)
+                    Select Case Mid(Datensatz, 1, 1)
                         Case Chr(1)
                         Case Else
-                            ReadDvVerteil(Mid(dvVal, 26))
+                            ReadDvVerteil(Mid(Datensatz, 26))
                     End Select
                 Next m
             End If
@@ -454,23 +433,23 @@ Partial Public Class dv2kerio
             If System.IO.File.Exists(DvRoot & "\code\database\distrib.dat") Then
                 FileCopy(DvRoot & "\code\database\distrib.dat", ".\tmp\david.tmp")
 
-                convword = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
+                Content = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
 
                 If System.IO.File.Exists(DvRoot & "\code\database\distrib.del") Then
                     FileCopy(DvRoot & "\code\database\distrib.del", ".\tmp\david.tmp")
-                    convword2 = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
+                    Geloescht = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
                 Else
-                    convword2 = ""
+                    Geloescht = ""
                 End If
 
-                For m = 0 To CInt(Len(convword) / 900) - 1
+                For m = 0 To CInt(Len(Content) / 900) - 1
                     ' Characters 26 to 275 of each 900-character record give 250 characters,
                     ' the same slice that david.rdf passes on.
-                    dvVal = Mid(Mid(convword, m * 900 + 1, m * 900 + 900), 26, 250)
-                    If convword2 <> "" And Mid(convword2, m + 1, 1) <> Chr(1) Then
-                        ReadDvVerteil(dvVal)
-                    ElseIf convword2 = "" Then
-                        ReadDvVerteil(dvVal)
+                    Datensatz = Mid(Mid(Content, m * 900 + 1, m * 900 + 900), 26, 250)
+                    If Geloescht <> "" And Mid(Geloescht, m + 1, 1) <> Chr(1) Then
+                        ReadDvVerteil(Datensatz)
+                    ElseIf Geloescht = "" Then
+                        ReadDvVerteil(Datensatz)
                     End If
                 Next m
 
@@ -484,15 +463,15 @@ Partial Public Class dv2kerio
             If System.IO.File.Exists(DvRoot & "\archive\common\archive.urt") Then
                 FileCopy(DvRoot & "\archive\common\archive.urt", ".\tmp\david.tmp")
 
-                convword = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
+                Content = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
 
                 ' archive.urt uses 725-character records. Only records starting with two NULs
                 ' are evaluated.
-                For m = 0 To CInt(Len(convword) / 725) - 1
-                    dvVal = Mid(Mid(convword, m * 725 + 1, m * 725 + 725), 1, 275)
-                    Select Case Mid(dvVal, 1, 2)
+                For m = 0 To CInt(Len(Content) / 725) - 1
+                    Datensatz = Mid(Mid(Content, m * 725 + 1, m * 725 + 725), 1, 275)
+                    Select Case Mid(Datensatz, 1, 2)
                         Case Chr(0) + Chr(0)
-                            ReadDvVerteilArc(dvVal)
+                            ReadDvVerteilArc(Datensatz)
                     End Select
                 Next m
             End If
@@ -505,19 +484,19 @@ Partial Public Class dv2kerio
             If System.IO.File.Exists(DvRoot & "\apps\postman\code\postman.dat") Then
                 FileCopy(DvRoot & "\apps\postman\code\postman.dat", ".\tmp\david.tmp")
 
-                convword = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
+                Content = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
 
                 ' The relay server name is in characters 15 to 79, up to the first NUL.
                 ' Without a NUL, Mid gets length -1 and throws, so no relay row is added.
-                SMTPSrv = Mid(convword, 15, 65)
+                SMTPSrv = Mid(Content, 15, 65)
                 SMTPSrv = Mid(SMTPSrv, 1, InStr(SMTPSrv, Chr(0)) - 1)
                 ' The port is read little-endian from characters 942 and 943. For example,
                 ' 0x19 at 942 and 0x00 at 943 give "&H0019", which is 25.
-                ConvInt = "&H" & Microsoft.VisualBasic.Right("00" & Hex(Microsoft.VisualBasic.Asc(Mid(convword, 943, 1))).ToString, 2) + Microsoft.VisualBasic.Right("00" & Hex(Microsoft.VisualBasic.Asc(Mid(convword, 942, 1))).ToString, 2)
-                SMTPPrt = ConvInt.ToString()
+                PortNr = "&H" & Microsoft.VisualBasic.Right("00" & Hex(Microsoft.VisualBasic.Asc(Mid(Content, 943, 1))), 2) + Microsoft.VisualBasic.Right("00" & Hex(Microsoft.VisualBasic.Asc(Mid(Content, 942, 1))), 2)
+                SMTPPrt = PortNr.ToString()
                 ' The relay user name follows the first NUL + Chr(4) pair and ends at the next
                 ' NUL.
-                SMTPusr = Mid(convword, InStr(convword, Chr(0) & Chr(4)) + 2)
+                SMTPusr = Mid(Content, InStr(Content, Chr(0) & Chr(4)) + 2)
                 SMTPusr = Mid(SMTPusr, 1, InStr(SMTPusr, Chr(0)) - 1)
                 If SMTPSrv <> "" Then
                     dtSMTPRelay.Rows.Add(SMTPSrv, SMTPPrt, SMTPusr)
@@ -530,16 +509,16 @@ Partial Public Class dv2kerio
         Try
             If System.IO.File.Exists(DvRoot & "\apps\postman\code\postman.fwd") Then
                 FileCopy(DvRoot & "\apps\postman\code\postman.fwd", ".\tmp\david.tmp")
-                convword = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
+                Content = ArchiveEncoding.GetString(File.ReadAllBytes(".\tmp\david.tmp"))
                 ' postman.fwd uses 128-character records. An allowed sender is stored from
                 ' character 3 to the next NUL within the first 20 characters. If there is no
                 ' NUL there, Mid throws and the remaining records are skipped.
-                For m = 0 To CInt(Len(convword) / 128) - 1
-                    dvVal = Mid(Mid(convword, m * 128 + 1, m * 128 + 128), 1, 20)
-                    If Mid(dvVal, 1, 2) = Chr(0) + Chr(0) Then
-                        dvVal = Mid(dvVal, 3)
-                        dvVal = Mid(dvVal, 1, InStr(dvVal, Chr(0)) - 1)
-                        dtSMTPSender.Rows.Add(dvVal)
+                For m = 0 To CInt(Len(Content) / 128) - 1
+                    Datensatz = Mid(Mid(Content, m * 128 + 1, m * 128 + 128), 1, 20)
+                    If Mid(Datensatz, 1, 2) = Chr(0) + Chr(0) Then
+                        Datensatz = Mid(Datensatz, 3)
+                        Datensatz = Mid(Datensatz, 1, InStr(Datensatz, Chr(0)) - 1)
+                        dtSMTPSender.Rows.Add(Datensatz)
                     End If
                 Next m
             End If
