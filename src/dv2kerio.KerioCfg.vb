@@ -283,7 +283,7 @@ Partial Public Class dv2kerio
 
             FileClose(2)
 
-        Catch egen5 As Exception
+        Catch ex As Exception
             ' Any failure ends here, including a missing configuration file.
             FileClose(1, 2)
             RichTextBox501.Text = RichTextBox501.Text & "Fehler beim Speichern der Kerio Konfiguration. Zugriffsrechte?" & vbLf
@@ -298,18 +298,18 @@ Partial Public Class dv2kerio
         'Prüfen und Kopieren der CFG-Dateien mit Rückgabe des Pfades falls Ändern in Kerio auf gesperrt steht.
         'Backup der Datei wegen Recht
 
-        Dim strFileName As String = ""
-        Dim BkFilename As String
+        Dim TestFile As String = ""
+        Dim CfgFile As String
 
 
         ' The temporary name replaces the last character with "!", so "\mailserver.cfg" becomes
         ' "\mailserver.cf!".
-        strFileName = Mid(KerioPrg & Filename, 1, Len(KerioPrg & Filename) - 1) & "!"
+        TestFile = Mid(KerioPrg & Filename, 1, Len(KerioPrg & Filename) - 1) & "!"
         If (KerioPrg <> "" And File.Exists(KerioPrg & Filename)) Then
             Try
                 ' The copy is taken first so the original content can be restored after the write
                 ' test.
-                File.Copy(KerioPrg & Filename, strFileName, True) ' Test schreibrechte
+                File.Copy(KerioPrg & Filename, TestFile, True) ' Test schreibrechte
 
                 ' Appending a blank line proves write access, and copying the temporary file back
                 ' with overwrite removes that line again. File number 2 is closed before
@@ -318,15 +318,15 @@ Partial Public Class dv2kerio
 
                 PrintLine(2, "")
                 FileClose(2)
-                File.Copy(strFileName, KerioPrg & Filename, True)
-                If File.Exists(strFileName) Then
-                    Kill(strFileName)
+                File.Copy(TestFile, KerioPrg & Filename, True)
+                If File.Exists(TestFile) Then
+                    Kill(TestFile)
                 End If
 
-                BkFilename = KerioPrg & Filename
-            Catch egen5 As Exception
-                If File.Exists(strFileName) Then
-                    Kill(strFileName)
+                CfgFile = KerioPrg & Filename
+            Catch ex As Exception
+                If File.Exists(TestFile) Then
+                    Kill(TestFile)
                 End If
                 ' An existing copy in the cfg folder is kept, not refreshed from the installed
                 ' file.
@@ -339,20 +339,20 @@ Partial Public Class dv2kerio
                 End If
                 CfgInStore = True
 
-                BkFilename = Application.StartupPath & "\cfg" & Filename
+                CfgFile = Application.StartupPath & "\cfg" & Filename
             End Try
         Else
             ' With no install path or no installed file, the cfg folder path is returned even if
             ' no copy exists there yet.
-            If File.Exists(strFileName) Then
-                Kill(strFileName)
+            If File.Exists(TestFile) Then
+                Kill(TestFile)
             End If
             If Not Directory.Exists(Application.StartupPath & "\cfg") Then
                 System.IO.Directory.CreateDirectory(Application.StartupPath & "\cfg")
             End If
-            BkFilename = Application.StartupPath & "\cfg" & Filename
+            CfgFile = Application.StartupPath & "\cfg" & Filename
         End If
-        Return BkFilename
+        Return CfgFile
 
     End Function
     ''' <summary>

@@ -240,14 +240,14 @@ Partial Public Class dv2kerio
     Private Sub ShowPublicFolder()
 
         Dim oAPI As DvApi32.IApplication = CreateObject("DVOBJAPILib.DvISEAPI", "")
-        Dim oDoc As Account
-        Dim EventArchive As DvApi32.Archive
+        Dim oAccount As Account
+        Dim DvArchive As DvApi32.Archive
 
         Dim dvDir As String
         Dim keriodir As String
         Dim folder As String
 
-        oDoc = oAPI.Logon(TextBox211.Text, dvUsername, dvPassword, "", "", dvAuthStr)
+        oAccount = oAPI.Logon(TextBox211.Text, dvUsername, dvPassword, "", "", dvAuthStr)
 
         DataGridView401.Rows.Clear()
 
@@ -258,12 +258,12 @@ Partial Public Class dv2kerio
             If dvDir.ToLower.StartsWith(DvRoot + "\archive\" + "user") Then
 
             Else
-                EventArchive = oDoc.ArchiveFromID(dvDir)
+                DvArchive = oAccount.ArchiveFromID(dvDir)
 
                 ' Same offset as in ScanDir. The part below "\archive\" is lowercased and used as
                 ' the target folder name.
                 keriodir = LCase(Mid(dvDir, Len(DvRoot) + 10))
-                folder = TrimShowname(EventArchive.DisplayName)
+                folder = TrimShowname(DvArchive.DisplayName)
 
                 DataGridView401.Rows.Add(keriodir, folder, True)
             End If
