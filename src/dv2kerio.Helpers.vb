@@ -272,13 +272,13 @@ Partial Public Class dv2kerio
         Dim emlTimeDate As String
         If Len(dvTimeDate) = 10 And Mid(dvTimeDate, 3, 1) = "." And Mid(dvTimeDate, 6, 1) = "." Then
             emlTimeDate = Mid(dvTimeDate, 7, 4) + Mid(dvTimeDate, 4, 2) + Mid(dvTimeDate, 1, 2)
-        ElseIf Len(dvTimeDate) = 19 And Mid(dvTimeDate, 3, 1) = "." And Mid(dvTimeDate, 6, 1) = "." And Len(dvTimeDate) = 19 And Mid(dvTimeDate, 14, 1) = ":" And Mid(dvTimeDate, 17, 1) = ":" Then
+        ElseIf Len(dvTimeDate) = 19 And Mid(dvTimeDate, 3, 1) = "." And Mid(dvTimeDate, 6, 1) = "." And Mid(dvTimeDate, 14, 1) = ":" And Mid(dvTimeDate, 17, 1) = ":" Then
             emlTimeDate = Mid(dvTimeDate, 7, 4) + Mid(dvTimeDate, 4, 2) + Mid(dvTimeDate, 1, 2)
             emlTimeDate = emlTimeDate + "T" + Mid(dvTimeDate, 12, 2) + Mid(dvTimeDate, 15, 2) + Mid(dvTimeDate, 18, 2)
         Else
             emlTimeDate = ""
         End If
-        Return (emlTimeDate)
+        Return emlTimeDate
     End Function
 
     'Kodierung nach Base64 durchfuehren

@@ -65,9 +65,7 @@ Partial Public Class dv2kerio
                             sAllMail = sAllMail & ";" & Mid(sMail1, 1, InStr(sMail1, "@") - 1)
                         End If
                     End If
-                    Dim g As System.Guid
-                    g = System.Guid.NewGuid()
-                    sGuid = g.ToString
+                    sGuid = System.Guid.NewGuid.ToString
                     PrintLine(2, "  <listitem>")
                     PrintLine(2, "    <variable name=" & Chr(34) & "Name" & Chr(34) & ">" & User & "</variable>")
                     PrintLine(2, "    <variable name=" & Chr(34) & "Domain" & Chr(34) & ">" & Domain & "</variable>")
@@ -210,14 +208,12 @@ Partial Public Class dv2kerio
     ''' "" when no row matches.
     ''' </summary>
     Private Function KerioPublic(ByVal DvFolder As String) As String
-        Dim KerioFolder As String
         For Each Row In dtMigrate.Rows
-            KerioFolder = Row(0)
-            If DvFolder = KerioFolder Then
-                Return (Row(1))
+            If DvFolder = Row(0) Then
+                Return Row(1)
             End If
         Next
-        Return ("")
+        Return ""
     End Function
 #End Region
 End Class
