@@ -262,8 +262,8 @@ Partial Public Class dv2kerio
                                     UserName = Encoding.GetEncoding(850).GetString(System.Text.Encoding.Default.GetBytes(Mid(Feld, 2)))
                                     ' Only the part before the first tab is kept as the user
                                     ' name.
-                                    If InStr(UserName, Chr(9)) > 0 Then
-                                        UserName = Mid(UserName, 1, InStr(UserName, Chr(9)) - 1)
+                                    If InStr(UserName, vbTab) > 0 Then
+                                        UserName = Mid(UserName, 1, InStr(UserName, vbTab) - 1)
                                     End If
                                 Case Chr(9)
                                     'BName

@@ -96,7 +96,7 @@ Partial Public Class dv2kerio
 			End Try
 			Try
 				' The comparison ignores case, so any spelling of "tobit" turns iCal on.
-				If LCase(UCase(LoadCfg("Common", "iCal"))) = "tobit" Then
+				If LCase(LoadCfg("Common", "iCal")) = "tobit" Then
 					iCal = True
 				End If
 			Catch ex As Exception

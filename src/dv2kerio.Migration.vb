@@ -122,7 +122,7 @@ Partial Public Class dv2kerio
 
                                 FileOpen(2, KerioMail & "\mail\" & DvLineVar & "\status.fld", OpenMode.Output)
                                 PrintLine(2, "T0")
-                                PrintLine(2, (Guid.NewGuid.ToString))
+                                PrintLine(2, Guid.NewGuid.ToString)
                                 ' V is the folder's creation time in UTC seconds since 1970, as 8
                                 ' hex digits. For example, 1500000000 seconds is written as
                                 ' "V59682f00". A new parent folder starts with U00000001 and M0.
@@ -150,7 +150,7 @@ Partial Public Class dv2kerio
 
                                 FileOpen(2, KerioMail & "\mail\" & DvLineSub & "\status.fld", OpenMode.Output)
                                 PrintLine(2, "T0")
-                                PrintLine(2, (Guid.NewGuid.ToString))
+                                PrintLine(2, Guid.NewGuid.ToString)
                                 ' This uses the same V, U and M layout as the parent folder's
                                 ' status.fld above.
                                 FolderTime = CInt((Directory.GetCreationTime(KerioMail & "\" & "mail" & "\" & DvLineSub).ToUniversalTime - New DateTime(1970, 1, 1, 0, 0, 0)).TotalSeconds())
@@ -273,8 +273,8 @@ Partial Public Class dv2kerio
                                                     ' Count in two hex digits, for example ".$0B" for
                                                     ' 11. Existing part files are not touched.
                                                     For CounterPictVar = 0 To DvMessageItems.Item(Counter).Attachments.Count
-                                                        If Not File.Exists(DvFields.Item("FileName").Value + ".$" + Strings.Right("00" & Hex(CounterPictVar).ToString, 2)) Then
-                                                            FileOpen(2, DvFields.Item("FileName").Value + ".$" + Strings.Right("00" & Hex(CounterPictVar).ToString, 2), OpenMode.Output)
+                                                        If Not File.Exists(DvFields.Item("FileName").Value + ".$" + Strings.Right("00" & Hex(CounterPictVar), 2)) Then
+                                                            FileOpen(2, DvFields.Item("FileName").Value + ".$" + Strings.Right("00" & Hex(CounterPictVar), 2), OpenMode.Output)
                                                             PrintLine(2, "")
                                                             FileClose(2)
                                                         End If
@@ -740,13 +740,13 @@ Partial Public Class dv2kerio
                                                         '03-01-2018 end
                                                         emlLine = DvFields.Item("HTML").Value
                                                         DvLine = ""
-                                                        Do While InStr(emlLine, Chr(13) & Chr(10)) <> 0
+                                                        Do While InStr(emlLine, vbNewLine) <> 0
                                                             If DvLine = "" Then
-                                                                DvLine = Trim(Mid(emlLine, 1, InStr(emlLine, Chr(13) & Chr(10)) - 1))
+                                                                DvLine = Trim(Mid(emlLine, 1, InStr(emlLine, vbNewLine) - 1))
                                                             Else
-                                                                DvLine = DvLine + vbNewLine + " " + Trim(Mid(emlLine, 1, InStr(emlLine, Chr(13) & Chr(10)) - 1))
+                                                                DvLine = DvLine + vbNewLine + " " + Trim(Mid(emlLine, 1, InStr(emlLine, vbNewLine) - 1))
                                                             End If
-                                                            emlLine = Mid(emlLine, InStr(emlLine, Chr(13) & Chr(10)) + 2)
+                                                            emlLine = Mid(emlLine, InStr(emlLine, vbNewLine) + 2)
                                                         Loop
                                                         If DvLine = "" And emlLine <> "" Then
                                                             DvLine = emlLine
@@ -854,7 +854,7 @@ Partial Public Class dv2kerio
                                         FileClose(2)
                                         emlMID = emlMID - 1
 
-                                        FehlerText = "Fehler: Keine Typenzuweisung möglich," & Fehlermeldung(ex.Message.ToString) & "," & DvArchiveID & ",#" & Counter
+                                        FehlerText = "Fehler: Keine Typenzuweisung möglich," & Fehlermeldung(ex.Message) & "," & DvArchiveID & ",#" & Counter
                                         WriteLine(1, FehlerText)
                                         FehlerInfo = FehlerInfo & FehlerText & vbLf
                                         Fehler = Fehler + 1
@@ -877,7 +877,7 @@ Partial Public Class dv2kerio
                                     FileClose(2)
                                     emlMID = emlMID - 1
 
-                                    FehlerText = "Fehler: Keine Typenzuweisung möglich," & Fehlermeldung(ex2.Message.ToString) & "," & DvArchiveID & ",#" & Counter
+                                    FehlerText = "Fehler: Keine Typenzuweisung möglich," & Fehlermeldung(ex2.Message) & "," & DvArchiveID & ",#" & Counter
                                     WriteLine(1, FehlerText)
                                     FehlerInfo = FehlerInfo & FehlerText & vbLf
                                     Fehler = Fehler + 1
@@ -1254,7 +1254,7 @@ Partial Public Class dv2kerio
                                 PrintLine(2, "T0")
                             End If
 
-                            PrintLine(2, (Guid.NewGuid.ToString))
+                            PrintLine(2, Guid.NewGuid.ToString)
                             ' This is the same V encoding as for new parent folders: UTC creation
                             ' seconds since 1970 in 8 hex digits.
                             FolderTime = CInt((Directory.GetCreationTime(KerioMail & "\" & "mail" & "\" & KerioFolder).ToUniversalTime - New DateTime(1970, 1, 1, 0, 0, 0)).TotalSeconds())
@@ -1264,7 +1264,7 @@ Partial Public Class dv2kerio
                             ' counted down in emlMID. For an empty archive, CounterVar is -1, so
                             ' both stay unchanged.
                             PrintLine(2, "U" & Strings.Right("00000000" & Convert.ToString(emlUID + CounterVar + 1, 16), 8))
-                            PrintLine(2, "M" & Trim(CInt(emlMID + CounterVar + 1)))
+                            PrintLine(2, "M" & Trim(emlMID + CounterVar + 1))
 
                             If DvDisplayType = 4 Then
                                 PrintLine(2, "WIPF.Contact")
@@ -1292,7 +1292,7 @@ Partial Public Class dv2kerio
                                 If Mid(DvText, 1, 1) = "U" Then
                                     PrintLine(3, "U" & Strings.Right("00000000" & Convert.ToString(emlUID + CounterVar + 1, 16), 8))
                                 ElseIf Mid(DvText, 1, 1) = "M" Then
-                                    PrintLine(3, "M" & Trim(CInt(emlMID + CounterVar + 1)))
+                                    PrintLine(3, "M" & Trim(emlMID + CounterVar + 1))
                                 Else
                                     PrintLine(3, DvText)
                                 End If
