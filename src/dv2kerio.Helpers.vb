@@ -1,20 +1,8 @@
-Imports System
-Imports System.IO
-Imports System.ComponentModel
-Imports System.Runtime.InteropServices
-
 Imports System.Text
-Imports System.Data
-Imports System.Data.OleDb
-Imports System.Xml.XPath
-Imports System.Math
-Imports System.Windows.Forms
 
 Partial Public Class dv2kerio
     Inherits Form
 
-#Region "Declare's"
-#End Region
 #Region "Ini-Datei"
     Private Function LoadCfg(ByVal strSection As String, ByVal strKey As String) As String
         ' The value is limited by the 1024-character buffer. n is the number of characters copied,

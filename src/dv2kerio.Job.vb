@@ -1,5 +1,3 @@
-Imports System.Net.Sockets
-
 Partial Public Class dv2kerio
     Inherits System.Windows.Forms.Form
 

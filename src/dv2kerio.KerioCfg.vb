@@ -1,6 +1,4 @@
 Imports System.IO
-Imports System.Data.SqlClient
-Imports Microsoft.Win32
 
 Partial Public Class dv2kerio
     Inherits System.Windows.Forms.Form

@@ -1,6 +1,5 @@
 Option Explicit On
-Imports System.IO
-Imports System.Text
+
 Partial Public Class dv2kerio
 
     Inherits System.Windows.Forms.Form

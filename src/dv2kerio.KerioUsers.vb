@@ -1,7 +1,3 @@
-Imports DvApi32
-Imports Microsoft.VisualBasic.FileIO.FileSystem
-Imports System.Text.RegularExpressions
-
 Partial Public Class dv2kerio
     Inherits System.Windows.Forms.Form
 

@@ -1,8 +1,5 @@
 Option Explicit On
 
-Imports System.Data.OleDb
-Imports Microsoft.Win32
-
 Partial Public Class dv2kerio
     Inherits System.Windows.Forms.Form
 

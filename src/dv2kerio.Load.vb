@@ -1,8 +1,4 @@
-Imports System.Runtime.InteropServices
 Imports System.IO
-Imports System.Collections.Generic
-Imports System.Threading
-Imports System.ComponentModel
 
 Partial Public Class dv2kerio
 	Inherits System.Windows.Forms.Form

@@ -1,14 +1,3 @@
-Imports System
-Imports System.Windows
-Imports System.Windows.Forms
-Imports System.Data
-Imports System.Data.SqlClient
-Imports System.Data.OleDb
-Imports System.IO
-Imports System.Threading
-Imports Microsoft.Win32
-Imports DvApi32
-
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class dv2kerio
     Inherits System.Windows.Forms.Form
