@@ -60,7 +60,7 @@ Partial Public Class dv2kerio
         CreateScanJob()
     End Sub
 
-    Private Sub DataGridView1_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView301.CellContentClick
+    Private Sub DataGridView301_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView301.CellContentClick
         ' Open Mailbox Configuration
         Dim strMailaccount As String
         Dim plDtRow As Integer 'Pointer auf dtUser Datensatz

@@ -26,7 +26,7 @@ Partial Public Class dv2kerio
         Dim UserAdr As String
         Dim NewAdr As String
         Dim UserID As String
-        Dim Username As String
+        Dim UserName As String
         Dim Loginname As String
         Dim UserMailadr As String
         Dim BName As String

@@ -9,7 +9,7 @@ Partial Public Class dv2kerio
         RichTextBox501.Text = RichTextBox501.Text & "Lege Benutzerdaten an" & vbLf
         Dim User As String = ""
         Dim Domain As String = ""
-        Dim sMail1 As String = ""
+        Dim sMailList As String = ""
         Dim sMail As String = ""
         Dim sAllMail As String = Nothing
         Dim sPath As String
@@ -34,9 +34,9 @@ Partial Public Class dv2kerio
                     ' Cleared for each row so the listitem gets only this user's extra addresses.
                     dtMailTemp.Reset()
                     dtMailTemp.Columns.Add("Name", Type.GetType("System.String"))
-                    sMail1 = row(3)
-                    Do While InStr(sMail1, ";") <> 0
-                        sMail = Mid(sMail1, 1, InStr(sMail1, ";") - 1)
+                    sMailList = row(3)
+                    Do While InStr(sMailList, ";") <> 0
+                        sMail = Mid(sMailList, 1, InStr(sMailList, ";") - 1)
                         ' The first address of the row fixes User and Domain. Later addresses are
                         ' kept only when their domain equals it, and only their local part is
                         ' stored.
@@ -51,17 +51,17 @@ Partial Public Class dv2kerio
                                 sAllMail = sAllMail & ";" & Mid(sMail, 1, InStr(sMail, "@") - 1)
                             End If
                         End If
-                        sMail1 = Mid(sMail1, InStr(sMail1, ";") + 1)
+                        sMailList = Mid(sMailList, InStr(sMailList, ";") + 1)
                     Loop
                     If Domain = "" Then
-                        User = Mid(sMail1, 1, InStr(sMail1, "@") - 1)
-                        Domain = Mid(sMail1, InStr(sMail1, "@") + 1)
-                    ElseIf Domain = Mid(sMail1, InStr(sMail1, "@") + 1) Then
-                        dtMailTemp.Rows.Add(Mid(sMail1, 1, InStr(sMail1, "@") - 1))
+                        User = Mid(sMailList, 1, InStr(sMailList, "@") - 1)
+                        Domain = Mid(sMailList, InStr(sMailList, "@") + 1)
+                    ElseIf Domain = Mid(sMailList, InStr(sMailList, "@") + 1) Then
+                        dtMailTemp.Rows.Add(Mid(sMailList, 1, InStr(sMailList, "@") - 1))
                         If sAllMail = Nothing Then
-                            sAllMail = Mid(sMail1, 1, InStr(sMail1, "@") - 1)
+                            sAllMail = Mid(sMailList, 1, InStr(sMailList, "@") - 1)
                         Else
-                            sAllMail = sAllMail & ";" & Mid(sMail1, 1, InStr(sMail1, "@") - 1)
+                            sAllMail = sAllMail & ";" & Mid(sMailList, 1, InStr(sMailList, "@") - 1)
                         End If
                     End If
                     sGuid = System.Guid.NewGuid.ToString
@@ -130,7 +130,7 @@ Partial Public Class dv2kerio
                     ' marks the next address as the first one.
                     User = ""
                     Domain = ""
-                    sMail1 = ""
+                    sMailList = ""
                     sAllMail = Nothing
                 End If
                 ' This counts every row whose mail column is not null, even one without "@" or

@@ -25,26 +25,26 @@ Partial Public Class dv2kerio
     ''' For example, 65 (1000001) gives "SU,SA". Bits above 6 are cut off, and 0 gives "".
     ''' </summary>
     Private Function CalWeekMask(ByVal IntNum As Integer) As String
-        Dim Text1, Text2 As String
-        Dim Ch As Integer
-        Text1 = ""
-        Text2 = ""
+        Dim Bits, Days As String
+        Dim Bit As Integer
+        Bits = ""
+        Days = ""
         Do
-            Ch = IntNum Mod 2
-            Text1 = Text1 & CStr(Ch)
+            Bit = IntNum Mod 2
+            Bits = Bits & CStr(Bit)
             IntNum = IntNum \ 2
         Loop While IntNum <> 0
-        Text1 = Strings.Left(Text1 & "0000000", 7)
-        For Ch = 0 To 6
-            If Mid(Text1, Ch + 1, 1) = "1" Then
-                If Text2 = "" Then
-                    Text2 = CalDay(Ch)
+        Bits = Strings.Left(Bits & "0000000", 7)
+        For Bit = 0 To 6
+            If Mid(Bits, Bit + 1, 1) = "1" Then
+                If Days = "" Then
+                    Days = CalDay(Bit)
                 Else
-                    Text2 = Text2 & "," & CalDay(Ch)
+                    Days = Days & "," & CalDay(Bit)
                 End If
             End If
         Next
-        Return Text2
+        Return Days
     End Function
     ''' <summary>
     ''' Converts minutes to a day/hour/minute string. For example, 1530 gives "1D1H30M". Fractions

@@ -40,7 +40,7 @@ Partial Public Class dv2kerio
             Dim FilterText As String
             Dim FilterT As Integer
             Dim CounterPictVar As Integer
-            Dim AnhangVar As String
+            Dim AnhangName As String
             Dim AnhangBoundary As String
             Dim DvArchiveTemp As DvApi32.Archive = Nothing
             Dim DvTempFileName As String
@@ -1121,7 +1121,7 @@ Partial Public Class dv2kerio
                                             If AddressItem.Attachments.Count > 0 Then
                                                 ' Only the first attachment is exported, as the
                                                 ' contact photo.
-                                                AnhangVar = AddressItem.Attachments.Item(0).FileName
+                                                AnhangName = AddressItem.Attachments.Item(0).FileName
 
                                                 ' A photo file that is missing gives an empty part,
                                                 ' not the photo of the contact before.
@@ -1144,27 +1144,27 @@ Partial Public Class dv2kerio
                                                 ' dot, and unknown extensions are sent as
                                                 ' image/jpeg. A name without a dot gets no
                                                 ' Content-Type line.
-                                                For CounterPictVar = Len(AnhangVar) To 1 Step -1
-                                                    If Mid(AnhangVar, CounterPictVar, 1) = "." Then
-                                                        Select Case LCase(Mid(AnhangVar, CounterPictVar + 1))
+                                                For CounterPictVar = Len(AnhangName) To 1 Step -1
+                                                    If Mid(AnhangName, CounterPictVar, 1) = "." Then
+                                                        Select Case LCase(Mid(AnhangName, CounterPictVar + 1))
                                                             Case "bmp"
-                                                                PrintLine(2, "Content-Type: image/bmp; name=" + Chr(34) + AnhangVar + Chr(34))
+                                                                PrintLine(2, "Content-Type: image/bmp; name=" + Chr(34) + AnhangName + Chr(34))
                                                             Case "gif"
-                                                                PrintLine(2, "Content-Type: image/gif; name=" + Chr(34) + AnhangVar + Chr(34))
+                                                                PrintLine(2, "Content-Type: image/gif; name=" + Chr(34) + AnhangName + Chr(34))
                                                             Case "jpg", "jpeg", "jpe"
-                                                                PrintLine(2, "Content-Type: image/jpeg; name=" + Chr(34) + AnhangVar + Chr(34))
+                                                                PrintLine(2, "Content-Type: image/jpeg; name=" + Chr(34) + AnhangName + Chr(34))
                                                             Case "png"
-                                                                PrintLine(2, "Content-Type: image/png; name=" + Chr(34) + AnhangVar + Chr(34))
+                                                                PrintLine(2, "Content-Type: image/png; name=" + Chr(34) + AnhangName + Chr(34))
                                                             Case "tif", "tiff"
-                                                                PrintLine(2, "Content-Type: image/tiff; name=" + Chr(34) + AnhangVar + Chr(34))
+                                                                PrintLine(2, "Content-Type: image/tiff; name=" + Chr(34) + AnhangName + Chr(34))
                                                             Case Else
-                                                                PrintLine(2, "Content-Type: image/jpeg; name=" + Chr(34) + AnhangVar + Chr(34))
+                                                                PrintLine(2, "Content-Type: image/jpeg; name=" + Chr(34) + AnhangName + Chr(34))
                                                         End Select
                                                         Exit For
                                                     End If
                                                 Next
 
-                                                PrintLine(2, "Content-Disposition: attachment; filename=" + Chr(34) + AnhangVar + Chr(34))
+                                                PrintLine(2, "Content-Disposition: attachment; filename=" + Chr(34) + AnhangName + Chr(34))
                                                 PrintLine(2, "Content-Transfer-Encoding: base64")
                                                 PrintLine(2, "Content-Id: <" + DvVCardID + "@" + KerioDomain + ">")
                                                 PrintLine(2, "")

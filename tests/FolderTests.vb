@@ -69,10 +69,10 @@ Public Class FolderTests
         Start("[Common]", "NextGen=True")
         Form.CheckBox242.Checked = True
         Run("ShowUserFolder")
-        Run("DataGridView1_CellContentClick", Form.DataGridView301, New DataGridViewCellEventArgs(10, 1))
+        Run("DataGridView301_CellContentClick", Form.DataGridView301, New DataGridViewCellEventArgs(10, 1))
         Assert.False(Match.Visible)
 
-        Run("DataGridView1_CellContentClick", Form.DataGridView301, New DataGridViewCellEventArgs(10, 0))
+        Run("DataGridView301_CellContentClick", Form.DataGridView301, New DataGridViewCellEventArgs(10, 0))
         Assert.True(Match.Visible)
         Assert.False(Form.Enabled)
         Assert.Equal("Max Muster", Match.TextBox311.Text)
